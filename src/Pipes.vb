@@ -77,6 +77,26 @@ Public Class Pipes
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Collects the survey figures of model space and sets the scroll bar so that scrolling reaches
+    ''' each of them once.
+    ''' </summary>
+    Private Sub findPipeFigures()
+        pipeFigures = New ObjectIdCollection
+        Dim sfRxClass As Autodesk.AutoCAD.Runtime.RXClass = Autodesk.AutoCAD.Runtime.RXObject.GetClass(GetType(SurveyFigure))
+        Using DBTrans As Transaction = acCurDb.TransactionManager.StartTransaction
+            Dim bt As BlockTable = DBTrans.GetObject(acCurDb.BlockTableId, OpenMode.ForRead)
+            Dim btr As BlockTableRecord = DBTrans.GetObject(bt(BlockTableRecord.ModelSpace), OpenMode.ForRead)
+            For Each objId As ObjectId In btr
+                If objId.ObjectClass.IsDerivedFrom(sfRxClass) Then pipeFigures.Add(objId)
+            Next
+        End Using
+        ' Scrolling stops at Maximum - LargeChange + 1, so with LargeChange 1 the values 0 to
+        ' Maximum are the figures' indexes.
+        barPipes.LargeChange = 1
+        barPipes.Maximum = Math.Max(pipeFigures.Count - 1, 0)
+    End Sub
+
     Private Sub getNetworks()
         comboPN.Items.Clear() 'clear list in case it is reloaded
         pnd.Clear() 'clear list in case it is reloaded

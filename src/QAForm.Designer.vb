@@ -27,6 +27,7 @@ Partial Class QAForm
         Me.Label1 = New System.Windows.Forms.Label()
         Me.Label2 = New System.Windows.Forms.Label()
         Me.Button1 = New System.Windows.Forms.Button()
+        Me.Button2 = New System.Windows.Forms.Button()
         Me.SuspendLayout()
         '
         'comboSurfaces
@@ -74,6 +75,15 @@ Partial Class QAForm
         Me.Button1.Text = "Ok"
         Me.Button1.UseVisualStyleBackColor = True
         '
+        'Button2
+        '
+        Me.Button2.Location = New System.Drawing.Point(213, 81)
+        Me.Button2.Name = "Button2"
+        Me.Button2.Size = New System.Drawing.Size(94, 23)
+        Me.Button2.TabIndex = 5
+        Me.Button2.Text = "Segment QA"
+        Me.Button2.UseVisualStyleBackColor = True
+        '
         'QAForm
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
@@ -81,6 +91,7 @@ Partial Class QAForm
         Me.ClientSize = New System.Drawing.Size(319, 122)
         Me.Controls.Add(Me.comboSurfaces)
         Me.Controls.Add(Me.Button1)
+        Me.Controls.Add(Me.Button2)
         Me.Controls.Add(Me.comboPG)
         Me.Controls.Add(Me.Label1)
         Me.Controls.Add(Me.Label2)
@@ -98,4 +109,5 @@ Partial Class QAForm
     Friend WithEvents Label1 As System.Windows.Forms.Label
     Friend WithEvents Label2 As System.Windows.Forms.Label
     Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents Button2 As System.Windows.Forms.Button
 End Class

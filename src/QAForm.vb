@@ -79,7 +79,7 @@ Public Class QAForm
 
     End Sub
 
-    Private Sub Button2_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub Button2_Click(sender As System.Object, e As System.EventArgs) Handles Button2.Click
         ' The drawing view gets focus so the selection prompt receives input.
         Utils.SetFocusToDwgView()
         segmentqa()

@@ -59,7 +59,7 @@ Public Class distForm
 
     End Sub
 
-    Private Sub buttonCreate_Click(sender As Object, e As EventArgs) Handles buttonCreate.Click
+    Protected Overridable Sub buttonCreate_Click(sender As Object, e As EventArgs) Handles buttonCreate.Click
         Dim doc As Document = Core.Application.DocumentManager.MdiActiveDocument
         Dim db As Database = doc.Database
         Dim cDoc As CivilDocument = CivilApplication.ActiveDocument
