@@ -155,7 +155,8 @@ Public Class CheckCLForm
 
                   alignment.StationOffset(pt.Easting, pt.Northing, station, offset)
               Catch
-
+                  ' A point that the alignment cannot take has no offset to check.
+                  Continue For
               End Try
 
               ' CDbl parses with the current culture's decimal separator.

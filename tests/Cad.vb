@@ -23,6 +23,8 @@ Public Module Cad
             f.Close()
         Next
         Messages.Clear() : Answers.Clear() : actions.Clear()
+        While Host.ReadLine("") IsNot Nothing
+        End While
         Folder = Path.Combine(Path.GetTempPath(), "c3dcl-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Folder)
         Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop))
@@ -48,6 +50,17 @@ Public Module Cad
     Public Sub OnForm(Of T As Form)(action As Action(Of T))
         actions.Add(New KeyValuePair(Of Type, Action(Of Form))(GetType(T), Sub(f) action(CType(f, T))))
     End Sub
+
+    Public Sub ChooseAlignment(name As String)
+        OnForm(Of C3D_CL.alignmentForm)(Sub(f)
+                                            f.listAlignments.SelectedItem = name
+                                            f.buttonOk.PerformClick()
+                                        End Sub)
+    End Sub
+
+    Public Function Num(text As String) As Double
+        Return Double.Parse(text, Globalization.CultureInfo.InvariantCulture)
+    End Function
 
     Public Function Form(Of T As Form)() As T
         Return Application.OpenForms.OfType(Of T)().Last()
