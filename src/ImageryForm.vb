@@ -389,7 +389,7 @@ Public Class ImageryForm
 
 
                 For i As Double = ssx To sex
-                    For j As Double = sey To ssy
+                    For j As Double = ssy To sey
 
                         Dim point_c_LL(), point_c_LR(), point_c_UL() As Double
                         Dim point_c_LL_m(), point_c_LR_m(), point_c_UL_m() As Double

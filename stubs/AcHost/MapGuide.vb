@@ -24,8 +24,15 @@ Namespace OSGeo.MapGuide
 
     Public Class MgCoordinateSystemTransform
         Friend T As ICoordinateTransformation
+        ''' <summary>Longitude beyond 180 or latitude beyond 90, or a result that is no number, throws.</summary>
         Public Function Transform(x As Double, y As Double) As MgCoordinate
+            If TypeOf T.SourceCS Is GeographicCoordinateSystem AndAlso (Math.Abs(x) > 180 OrElse Math.Abs(y) > 90) Then
+                Throw New ArgumentException("The point is outside the coordinate system's domain.")
+            End If
             Dim r = T.MathTransform.Transform(New Double() {x, y})
+            If Double.IsNaN(r(0)) OrElse Double.IsInfinity(r(0)) OrElse Double.IsNaN(r(1)) OrElse Double.IsInfinity(r(1)) Then
+                Throw New ArgumentException("The point is outside the coordinate system's domain.")
+            End If
             Return New MgCoordinate(r(0), r(1))
         End Function
     End Class
