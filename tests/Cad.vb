@@ -85,6 +85,21 @@ Public Module Cad
         Return f
     End Function
 
+    ''' <summary>A control of the form by its name, private ones too.</summary>
+    Public Function Find(f As Form, name As String) As Control
+        Return Flat(f).First(Function(c) c.Name = name)
+    End Function
+
+    ''' <summary>Pumps events until the condition holds, for at most ten seconds.</summary>
+    Public Sub WaitFor(condition As Func(Of Boolean))
+        Dim until = DateTime.Now.AddSeconds(10)
+        While Not condition() AndAlso DateTime.Now < until
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+        Assert.True(condition())
+    End Sub
+
     Private Function Flat(c As Control) As IEnumerable(Of Control)
         Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(Flat(x)))
     End Function

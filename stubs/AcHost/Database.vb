@@ -199,7 +199,13 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
     Public Class TransactionManager
         Friend Db As Database
-        Friend Stack As New List(Of Transaction)
+        ''' <summary>Open transactions, innermost last; each thread has its own.</summary>
+        Private ReadOnly stacks As New Threading.ThreadLocal(Of List(Of Transaction))(Function() New List(Of Transaction))
+        Friend ReadOnly Property Stack As List(Of Transaction)
+            Get
+                Return stacks.Value
+            End Get
+        End Property
         Public Function StartTransaction() As Transaction
             Dim t As New Transaction With {.Manager = Me}
             Stack.Add(t)
