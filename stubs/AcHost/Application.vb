@@ -122,7 +122,6 @@ Namespace Autodesk.AutoCAD.EditorInput
 
     Public Class PromptResult
         Public Property Status As PromptStatus
-        Public Property StringResult As String
     End Class
 
     Public Class PromptDoubleResult

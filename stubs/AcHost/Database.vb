@@ -33,11 +33,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return Db Is Nothing
             End Get
         End Property
-        Public ReadOnly Property IsErased As Boolean
-            Get
-                Return Not Db.Alive(Me)
-            End Get
-        End Property
         Public ReadOnly Property ObjectClass As RXClass
             Get
                 Return RXObject.GetClass(GetObject(OpenMode.ForRead).GetType())
@@ -82,11 +77,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public ReadOnly Property Database As Database
             Get
                 Return ObjectId.Db
-            End Get
-        End Property
-        Public ReadOnly Property IsErased As Boolean
-            Get
-                Return ObjectId.IsNull OrElse Not Database.Alive(ObjectId)
             End Get
         End Property
         Public Sub UpgradeOpen()
@@ -136,10 +126,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             ModelSpace.DrawOrderTableId = Add(New DrawOrderTable With {.Owner = ModelSpace}, -7)
             CType(NamedObjectsDictionaryId.GetObject(OpenMode.ForWrite), DBDictionary).SetAt("ACAD_LAYOUT", LayoutDictionaryId.GetObject(OpenMode.ForRead))
             If buildDefaultDrawing Then AcHost.DrawingFile.AddDefaults(Me)
-        End Sub
-
-        Public Sub New()
-            Me.New(True, True)
         End Sub
 
         Friend Function Civil() As CivilDocument

@@ -197,11 +197,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Sub AddVertexAt(index As Integer, pt As Point2d, bulge As Double, startWidth As Double, endWidth As Double)
             Points.Insert(index, pt)
         End Sub
-        Public ReadOnly Property NumberOfVertices As Integer
-            Get
-                Return Points.Count
-            End Get
-        End Property
         Friend Overrides ReadOnly Property IsClosed As Boolean
             Get
                 Return Closed

@@ -31,11 +31,6 @@ Namespace Autodesk.AutoCAD.Runtime
         Friend Sub New(t As Type)
             Type = t
         End Sub
-        Public ReadOnly Property Name As String
-            Get
-                Return Type.Name
-            End Get
-        End Property
         Public ReadOnly Property DxfName As String
             Get
                 Select Case Type.Name
@@ -67,9 +62,6 @@ Namespace Autodesk.AutoCAD.Geometry
         Public Sub New(x As Double, y As Double, z As Double)
             Me.X = x : Me.Y = y : Me.Z = z
         End Sub
-        Public Overrides Function ToString() As String
-            Return String.Format(Globalization.CultureInfo.InvariantCulture, "({0},{1},{2})", X, Y, Z)
-        End Function
     End Structure
 
     Public Structure Vector3d
