@@ -168,9 +168,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Dim ent As Entity = id.GetObject(OpenMode.ForRead)
                 Dim rec As String = ent.Record()
                 If rec Is Nothing Then Continue For
-                If Not layers.Has(ent.Layer) OrElse cloning = DuplicateRecordCloning.Replace Then
-                    If Not layers.Has(ent.Layer) Then layers.Add(New LayerTableRecord With {.Name = ent.Layer})
-                End If
+                If Not layers.Has(ent.Layer) Then layers.Add(New LayerTableRecord With {.Name = ent.Layer})
                 owner.AppendEntity(AcHost.DrawingFile.Parse(target, AcHost.DrawingFile.Fields(rec & "|layer=" & ent.Layer & ColorField(ent))))
             Next
         End Sub
