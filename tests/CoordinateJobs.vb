@@ -54,6 +54,13 @@ Public Class CoordinateJobs
         Dim images = Cad.Saved("IMAGE")
         Assert.InRange(images.Count, 4, 9)
         Assert.Equal(images.Count, defs.Count)
+        ' A 152.87 m zoom-18 tile is about 102.2 m of UTM ground at 48 degrees north.
+        For Each img In images
+            Dim u = img("u").Split(","c).Select(AddressOf Cad.Num).ToArray(), v = img("v").Split(","c).Select(AddressOf Cad.Num).ToArray()
+            Assert.InRange(u(0), 101.5, 103)
+            Assert.InRange(v(1), 101.5, 103)
+            Assert.Equal({0.0, 0.0}, {u(1), v(0)})
+        Next
         Assert.All(defs, Sub(d) Assert.Matches("^http://127.0.0.1:\d+/arcgis/tile/18/\d+/\d+$", d("source")))
         Assert.Equal(images.Count, defs.Select(Function(d) d("source")).Distinct().Count())
         Assert.Equal("IMAGE", File.ReadAllLines(Path.Combine(Cad.Folder, "saved.dwg")).First(Function(l) l.StartsWith("IMAGE|") OrElse l.StartsWith("LINE|")).Split("|"c)(0))

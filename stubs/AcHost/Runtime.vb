@@ -90,7 +90,7 @@ Namespace Autodesk.AutoCAD.Geometry
     Public Structure CoordinateSystem3d
         Public ReadOnly Origin As Point3d, Xaxis As Vector3d, Yaxis As Vector3d
         Public Sub New(origin As Point3d, xAxis As Vector3d, yAxis As Vector3d)
-            Me.Origin = origin : Xaxis = xAxis : Yaxis = yAxis
+            Me.Origin = origin : Me.Xaxis = xAxis : Me.Yaxis = yAxis
         End Sub
     End Structure
 
