@@ -58,10 +58,6 @@ Public Module Cad
                                         End Sub)
     End Sub
 
-    Public Function Num(text As String) As Double
-        Return Double.Parse(text, Globalization.CultureInfo.InvariantCulture)
-    End Function
-
     Public Function Form(Of T As Form)() As T
         Return Application.OpenForms.OfType(Of T)().Last()
     End Function
@@ -75,14 +71,7 @@ Public Module Cad
     Public Function Saved(kind As String) As List(Of Dictionary(Of String, String))
         Dim file = Path.Combine(Folder, "saved.dwg")
         Host.Save(file)
-        Return IO.File.ReadAllLines(file).Select(AddressOf Fields).Where(Function(f) f("kind") = kind).ToList()
-    End Function
-
-    Public Function Fields(line As String) As Dictionary(Of String, String)
-        Dim parts = line.Split("|"c)
-        Dim f = parts.Skip(1).ToDictionary(Function(p) p.Substring(0, p.IndexOf("="c)), Function(p) p.Substring(p.IndexOf("="c) + 1))
-        f("kind") = parts(0)
-        Return f
+        Return IO.File.ReadAllLines(file).Select(AddressOf DrawingFile.Fields).Where(Function(f) f("kind") = kind).ToList()
     End Function
 
     ''' <summary>A control of the form by its name, private ones too.</summary>

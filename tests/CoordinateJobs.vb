@@ -18,8 +18,8 @@ Public Class CoordinateJobs
         Cad.Run("topcon")
         Dim pts = Cad.Saved("POINT")
         Assert.Equal({"1", "2"}, pts.Select(Function(p) p("desc")))
-        Dim p1 = pts(0)("at").Split(","c).Select(AddressOf Cad.Num).ToArray()
-        Dim p2 = pts(1)("at").Split(","c).Select(AddressOf Cad.Num).ToArray()
+        Dim p1 = pts(0)("at").Split(","c).Select(AddressOf DrawingFile.Num).ToArray()
+        Dim p2 = pts(1)("at").Split(","c).Select(AddressOf DrawingFile.Num).ToArray()
         Assert.Equal(500000, p1(0), 3)
         Assert.InRange(p1(1), 5316000, 5317000)
         Assert.InRange(p1(0) - p2(0), 600, 640)
@@ -56,7 +56,7 @@ Public Class CoordinateJobs
         Assert.Equal(images.Count, defs.Count)
         ' A 152.87 m zoom-18 tile is about 102.2 m of UTM ground at 48 degrees north.
         For Each img In images
-            Dim u = img("u").Split(","c).Select(AddressOf Cad.Num).ToArray(), v = img("v").Split(","c).Select(AddressOf Cad.Num).ToArray()
+            Dim u = img("u").Split(","c).Select(AddressOf DrawingFile.Num).ToArray(), v = img("v").Split(","c).Select(AddressOf DrawingFile.Num).ToArray()
             Assert.InRange(u(0), 101.5, 103)
             Assert.InRange(v(1), 101.5, 103)
             Assert.Equal({0.0, 0.0}, {u(1), v(0)})

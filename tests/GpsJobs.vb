@@ -47,9 +47,9 @@ Public Class GpsJobs
         Finally
             [Stop](feeder)
         End Try
-        Dim e = Cad.Num(Cad.Find(f, "textEasting").Text), n = Cad.Num(Cad.Find(f, "textNorthing").Text)
+        Dim e = DrawingFile.Num(Cad.Find(f, "textEasting").Text), n = DrawingFile.Num(Cad.Find(f, "textNorthing").Text)
         Assert.InRange(e, 481000, 482000)
-        Assert.Equal(n - 5300000, -Cad.Num(f.textOffset.Text), 6)
+        Assert.Equal(n - 5300000, -DrawingFile.Num(f.textOffset.Text), 6)
         Assert.Equal(Math.Floor((e - 400000) / 1000) & "+", f.textStation.Text.Substring(0, 3))
         Dim circle = Assert.Single(Cad.Saved("CIRCLE"))
         Assert.NotEqual("0,0,0", circle("center"))
@@ -67,7 +67,7 @@ Public Class GpsJobs
         Try
             f.cbTest.Checked = True
             Cad.WaitFor(Function() Cad.Find(f, "textLng").Text.StartsWith("-92.99"))
-            Assert.InRange(Cad.Num(Cad.Find(f, "textLat").Text), 48, 48.001)
+            Assert.InRange(DrawingFile.Num(Cad.Find(f, "textLat").Text), 48, 48.001)
         Finally
             [Stop](feeder)
             f.Close()

@@ -453,9 +453,7 @@ Namespace Autodesk.Civil.DatabaseServices.Styles
         Public Property Name As String
         Friend Families As New List(Of ObjectId)
         Public Function GetPartFamilyIdsByDomain(domain As DomainType) As ObjectIdCollection
-            Dim c As New ObjectIdCollection
-            For Each id In Families.Where(AddressOf Database.Alive) : c.Add(id) : Next
-            Return c
+            Return Database.Civil.Live(Families)
         End Function
         Friend Overrides Function Record() As String
             Return "PARTSLIST|name=" & Name

@@ -87,6 +87,7 @@ Namespace AcHost
             Dim g = Function(k As String) If(f.ContainsKey(k), f(k), "")
             Dim d = Function(k As String) If(f.ContainsKey(k), Num(f(k)), 0.0)
             Dim h = If(f.ContainsKey("handle"), CLng(f("handle")), 0L)
+            Dim families = Function() civ.PartsListIds.SelectMany(Function(i) CType(i.GetObject(OpenMode.ForRead), PartsList).Families)
             Dim obj As DBObject = Nothing
             Dim ent As Entity = Nothing
             Select Case f("kind")
@@ -107,7 +108,7 @@ Namespace AcHost
                     Dim list = Named(Of PartsList)(civ.PartsListIds, g("list"), Function(o) o.Name)
                     list.Families.Add(db.Add(New PartFamily With {.Name = g("name"), .List = list, .SweptShape = [Enum].Parse(GetType(SweptShapeType), g("shape"), True)}, h))
                 Case "PARTSIZE"
-                    Dim fam = Named(Of PartFamily)(civ.PartsListIds.SelectMany(Function(i) CType(i.GetObject(OpenMode.ForRead), PartsList).Families), g("family"), Function(o) o.Name)
+                    Dim fam = Named(Of PartFamily)(families(), g("family"), Function(o) o.Name)
                     Dim size As New PartSize With {.Name = g("name"), .Family = fam}
                     size.SizeDataRecord.Values(PartContextType.PipeInnerDiameter) = d("diameter")
                     size.SizeDataRecord.Values(PartContextType.PipeInnerWidth) = d("width")
@@ -162,7 +163,7 @@ Namespace AcHost
                         .Orientation = New CoordinateSystem3d(o, New Vector3d(u.X, u.Y, 0), New Vector3d(v.X, v.Y, 0))}
                 Case "PIPE"
                     Dim net = Named(Of Network)(civ.NetworkIds, g("network"), Function(o) o.Name)
-                    Dim fam = Named(Of PartFamily)(civ.PartsListIds.SelectMany(Function(i) CType(i.GetObject(OpenMode.ForRead), PartsList).Families), g("family"), Function(o) o.Name)
+                    Dim fam = Named(Of PartFamily)(families(), g("family"), Function(o) o.Name)
                     Dim p As New Pipe With {.Network = net, .Family = fam, .Size = Named(Of PartSize)(fam.Sizes, g("size"), Function(o) o.Name),
                         .Segment = New LineSegment3d(TryPoint(g("start")).Value, TryPoint(g("end")).Value), .Description = g("desc")}
                     If g("alignment") <> "" Then p.RefAlignmentId = Named(Of Alignment)(civ.GetAlignmentIds(), g("alignment"), Function(o) o.Name).ObjectId
