@@ -16,6 +16,7 @@ Public Class CheckCLForm
         Dim offset As Double
 
         Dim stoobj As New StationOffsetObject
+        Using tx As Transaction = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument.Database.TransactionManager.StartTransaction()
         alignment = AlignmentbyName(align)
 
         Try
@@ -33,12 +34,14 @@ Public Class CheckCLForm
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
 
         End Try
+        End Using
 
     End Function
 
   ''' <summary>
   ''' If several alignments share the name, the last one found is returned. If none match, Nothing
-  ''' is returned.
+  ''' is returned. Its transaction is committed into the caller's, so call this inside an open
+  ''' transaction and use the alignment before that one ends.
   ''' </summary>
   Private Function AlignmentbyName(ByVal name As String)
 
@@ -55,6 +58,7 @@ Public Class CheckCLForm
           AlignmentbyName = CLAlign
         End If
       Next
+      tx.Commit()
     End Using
 
   End Function
@@ -101,7 +105,6 @@ Public Class CheckCLForm
     Using tx As Transaction = db.TransactionManager.StartTransaction
       ' The Point column text is read back as an unsigned point number to find the CogoPoint.
       cpt = tx.GetObject(civildoc.CogoPoints.GetPointByPointNumber(CUInt(ListView1.Items(ListView1.FocusedItem.Index).SubItems(2).Text)), OpenMode.ForRead)
-    End Using
 
     System.Diagnostics.Debug.WriteLine("---2")
 
@@ -117,6 +120,7 @@ Public Class CheckCLForm
     Catch ex As Autodesk.AutoCAD.Runtime.Exception
 
     End Try
+    End Using
 
     System.Diagnostics.Debug.WriteLine("---3")
 
@@ -137,15 +141,15 @@ Public Class CheckCLForm
 
         Dim civildoc As CivilDocument = CivilApplication.ActiveDocument
 
+      Using tx As Transaction = db.TransactionManager.StartTransaction
         '-----------
         If ComboBox1.Text <> "" Then
             alignment = AlignmentbyName(alignname)
         End If
       '-------------
-
-      Using tx As Transaction = db.TransactionManager.StartTransaction
-          ' comboPG text must be a name loaded into pgd. Item throws on any other key, including
-          ' an empty one.
+          ' The check needs a listed alignment and point group, and a tolerance that is a number.
+          If alignment Is Nothing Or Not pgd.ContainsKey(comboPG.Text) Then MessageBox.Show("Please select an Alignment and a Point Group.") : Exit Sub
+          If Not Double.TryParse(txtTolerance.Text, Nothing) Then MessageBox.Show("Input invalid.") : Exit Sub
           Dim pg As PointGroup = tx.GetObject(pgd.Item(comboPG.Text), OpenMode.ForRead)
           ' Brings the group's membership up to date before its point numbers are read.
           pg.Update()

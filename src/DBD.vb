@@ -78,7 +78,8 @@ Public Class DBD
     End Sub
 
     ''' <summary>
-    ''' ang is in radians and dist in drawing units; the new line lies in model space.
+    ''' ang is in radians and dist in drawing units; the new line lies in model space. The start
+    ''' point and the bearing are taken in the current user coordinate system.
     ''' </summary>
     Public Sub drawline(ByVal ang As Object, ByVal dist As Object)
         Dim doc As Document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
@@ -91,19 +92,20 @@ Public Class DBD
         Dim ppr1 As PromptPointResult = doc.Editor.GetPoint(pr1)
         Dim ptX, ptY As Double
         Dim ppEnd As Point3d
-        ' Cancelling the prompt draws nothing.
-        If ppr1.Status <> PromptStatus.Cancel Then
+        ' Only an accepted point draws a line.
+        If ppr1.Status = PromptStatus.OK Then
             Dim ppStart As Point3d = ppr1.Value
             ptX = (Math.Cos(CDbl(ang))) * dist
             ptY = (Math.Sin(CDbl(ang))) * dist
-            ' The end point's Z is always 0, whatever the start point's Z is.
+            ' The end point's Z in the user coordinate system is always 0, whatever the start
+            ' point's Z is.
             ppEnd = New Point3d(ppStart.X + ptX, ppStart.Y + ptY, 0)
             Using trn As Transaction = db.TransactionManager.StartTransaction()
                 ' Writing to the drawing from a modeless window needs a document lock.
                 Dim lcmd As DocumentLock = doc.LockDocument()
                 Dim tbl As BlockTable = trn.GetObject(db.BlockTableId, OpenMode.ForRead)
                 Dim rec As BlockTableRecord = trn.GetObject(tbl(BlockTableRecord.ModelSpace), OpenMode.ForWrite)
-                Dim pline As New Line(ppStart, ppEnd)
+                Dim pline As New Line(ppStart.TransformBy(doc.Editor.CurrentUserCoordinateSystem), ppEnd.TransformBy(doc.Editor.CurrentUserCoordinateSystem))
                 rec.AppendEntity(pline)
                 trn.AddNewlyCreatedDBObject(pline, True)
                 trn.Commit()

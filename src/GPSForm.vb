@@ -119,11 +119,11 @@ Public Class GPSForm
         Dim c3d As CivilDocument = CivilApplication.ActiveDocument
         Dim sta, offset As Double
         Dim station As String
-        If Not comboBox1.Text = "" Then
+        If Not ComboBox2.Text = "" Then
             Dim Name As String = ComboBox2.Text
             Dim ali As Alignment
-            ali = AlignmentbyName(Name)
             Using acTrans As Transaction = db.TransactionManager.StartTransaction
+                ali = AlignmentbyName(Name)
                 Try
                     ' Any failure, including a position the alignment cannot resolve, only writes
                     ' a message and leaves the old station and offset shown.
@@ -194,9 +194,9 @@ Public Class GPSForm
                                 AppendTxtBox(textEasting, projloc.X)
                                 AppendTxtBox(textNorthing, projloc.Y)
 
-                                drawloc()
+                                Me.Invoke(New MethodInvoker(AddressOf drawloc))
 
-                            Catch ex As Autodesk.AutoCAD.Runtime.Exception
+                            Catch ex As System.Exception
                                 Debug.Print(ex.Message)
                             End Try
                         End If
@@ -212,16 +212,15 @@ Public Class GPSForm
                             Try
                                 ' GGA latitude is ddmm.mmmm: the first two characters are degrees
                                 ' and the rest are minutes divided by 60. For example, "5345.1400"
-                                ' gives 53 + 45.14/60 = 53.7523. The N/S field arr(3) is not read,
-                                ' so the result is never negative.
-                                lat = CDbl(Mid(arr(2), 1, 2)) _
-                                        + CDbl(Mid(arr(2), 3, 7)) / 60
+                                ' gives 53 + 45.14/60 = 53.7523, negated when the N/S field arr(3)
+                                ' is S.
+                                lat = If(arr(3) = "S", -1, 1) * (CDbl(Mid(arr(2), 1, 2)) _
+                                        + CDbl(Mid(arr(2), 3, 7)) / 60)
 
                                 ' Longitude is dddmm.mmmm with three degree digits. For example,
                                 ' "00145.9999" gives 1 + 45.9999/60 = 1.7667, which becomes
-                                ' -1.7667. The value is always negated as west, and the E/W field
-                                ' arr(5) is not read.
-                                lng = -1 * (CDbl(Mid(arr(4), 1, 3)) _
+                                ' -1.7667 when the E/W field arr(5) is W; east stays positive.
+                                lng = If(arr(5) = "E", 1, -1) * (CDbl(Mid(arr(4), 1, 3)) _
                                         + CDbl(Mid(arr(4), 4, 7)) / 60)
 
                                 AppendTxtBox(textLat, lat)
@@ -232,7 +231,7 @@ Public Class GPSForm
 
                                 AppendTxtBox(textEasting, gpsloc.X)
                                 AppendTxtBox(textNorthing, gpsloc.Y)
-                                drawloc()
+                                Me.Invoke(New MethodInvoker(AddressOf drawloc))
 
                             Catch
                                 Debug.Print("Error projecting")
@@ -380,7 +379,8 @@ Public Class GPSForm
 
     ''' <summary>
     ''' This returns Nothing when no alignment has the name. With duplicate names, the last match
-    ''' found wins.
+    ''' found wins. Its transaction is committed into the caller's, so call this inside an open
+    ''' transaction.
     ''' </summary>
     Private Function AlignmentbyName(ByVal name As String)
         Dim doc As Document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
@@ -393,6 +393,7 @@ Public Class GPSForm
                     AlignmentbyName = ali
                 End If
             Next
+            acTrans.Commit()
         End Using
     End Function
 

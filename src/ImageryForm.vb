@@ -102,10 +102,10 @@ Public Class ImageryForm
 
         Using myDocLock As DocumentLock = doc.LockDocument()
             Using acTrans As Transaction = myDb.TransactionManager.StartTransaction()
-                ' The definition key comes from the insertion easting. An existing definition with
+                ' The definition key comes from the insertion point. An existing definition with
                 ' the same key is reused instead of loading a new source. The "FRI" prefix is what
                 ' Button2_Click matches when deleting.
-                Dim rasID As String = "FRI" + CStr(insertionPoint(0))
+                Dim rasID As String = "FRI" + CStr(insertionPoint(0)) + "_" + CStr(insertionPoint(1))
                 Dim fileName As String = url
                 Dim created As Boolean = False
                 Dim sfDict As ObjectId = RasterImageDef.GetImageDictionary(myDb)
@@ -209,7 +209,7 @@ Public Class ImageryForm
         ' "12346_67890.png", so a tile placed again at the same spot overwrites the earlier file.
         Dim filename As String = CStr(Math.Round(insertionPoint(0), 0)) + "_" + CStr(Math.Round(insertionPoint(1), 0)) + ".png"
 
-        Dim client As New System.Net.WebClient()
+        Using client As New System.Net.WebClient()
         client.Headers.Set("user-agent", "Mozilla/5.0 (Windows NT 6.1) AppleWebKit/537.36 (KHTML, like Gecko) Chrome/41.0.2228.0 Safari/537.36")
 
         Try
@@ -227,7 +227,7 @@ Public Class ImageryForm
 
         Using myDocLock As DocumentLock = doc.LockDocument()
             Using acTrans As Transaction = myDb.TransactionManager.StartTransaction()
-                Dim rasID As String = "FRI" + CStr(insertionPoint(0))
+                Dim rasID As String = "FRI" + CStr(insertionPoint(0)) + "_" + CStr(insertionPoint(1))
                 Dim relFileName As String = subdir & "\" & filename
                 Dim created As Boolean = False
 
@@ -309,7 +309,7 @@ Public Class ImageryForm
                 acTrans.Commit()
             End Using
         End Using
-        client.Dispose()
+        End Using
     End Function
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
@@ -439,7 +439,7 @@ Public Class ImageryForm
                         End If
                     Next
                 Next
-            Catch ex As Autodesk.AutoCAD.Runtime.Exception
+            Catch ex As System.Exception
                 MessageBox.Show(ex.Message)
                 System.Diagnostics.Debug.WriteLine(ex.Message)
             End Try

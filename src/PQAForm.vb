@@ -94,7 +94,7 @@ Public Class PQAForm
         Dim S As String = "MTO DTM QUALITY ASSURANCE REPORT" & vbCrLf & "Path:," & doc.Name & vbCrLf & "Date:," & DateTime.Now.ToString("MM\/dd\/yyyy HH:mm") & vbCrLf & "Flags:,> " & approx1 & " *, > " & approx2 & " **, > " & approx3 & " ***, > " & approx4 & " ****" & vbCrLf & "Search Radius:," & txtMaxDist.Text & vbCrLf & "Point, Code, Easting, Northing, Elevation, DTM Elevation, Delta, Nearest Feature, Distance, Feature Elevation, Delta" & vbCrLf
 
         'Validate form input
-        If comboSurfaces.Text = "" Or comboPG.Text = "" Then
+        If Not sud.ContainsKey(comboSurfaces.Text) Or Not pgd.ContainsKey(comboPG.Text) Then
             MessageBox.Show("Please select a Surface and a Point Group.")
             Exit Sub
         End If
@@ -145,11 +145,13 @@ Public Class PQAForm
                 Dim sfid As ObjectId
                 sfid = GetClosestSurveyFigure(p.Location)
 
-                Dim sdd As SurveyFigure
-                sdd = trans.GetObject(sfid, OpenMode.ForRead)
+                ' Without a figure in reach the feature columns are blanked below, as past the
+                ' search radius.
+                Dim sdd As SurveyFigure = Nothing
+                If Not sfid.IsNull Then sdd = trans.GetObject(sfid, OpenMode.ForRead)
 
-                Dim rPoint As Point3d
-                rPoint = DirectCast(sdd, Curve).GetClosestPointTo(p.Location, False)
+                Dim rPoint As Point3d = p.Location
+                If sdd IsNot Nothing Then rPoint = DirectCast(sdd, Curve).GetClosestPointTo(p.Location, False)
                 Dim nsfd As Double
                 ' Horizontal distance only; Z is left out. For example, offsets of 3 and 4 give
                 ' 5.000.
@@ -166,10 +168,10 @@ Public Class PQAForm
                 Dim fr As String = fromSFflag
                 Dim el As Double = nsfelev
                 Dim cepl As Double = compnsfelev
-                nearestSF = sdd.Name
+                nearestSF = If(sdd Is Nothing, "", sdd.Name)
                 ' Past the search radius the feature elevation, delta and stars are blanked. The
                 ' nearest feature name and its distance are still reported.
-                If clo > txtMaxDist.Text Then
+                If clo > txtMaxDist.Text Or sdd Is Nothing Then
                     fr = ""
                     el = 0
                     cepl = 0

@@ -192,6 +192,7 @@ Public Class Pipes
     End Sub
 
     Private Sub buttonAddSize_Click(sender As Object, e As EventArgs) Handles buttonAddSize.Click
+        If Not pfd.ContainsKey(comboPF.Text) Then MessageBox.Show("Choose Pipe and Network") : Exit Sub
         Using DocLock As DocumentLock = acDoc.LockDocument
             Using DBTrans As Transaction = acDoc.Database.TransactionManager.StartTransaction
                 Dim pf As Autodesk.Civil.DatabaseServices.Styles.PartFamily
@@ -272,7 +273,7 @@ Public Class Pipes
             ' transaction.
             Dim partHeight As Double = getPartHeight() 'get value and convert to double
             Dim oid As ObjectId = pipeFigures.Item(barPipes.Value())
-            Dim sf As SurveyFigure = oid.Open(OpenMode.ForRead)
+            Using sf As SurveyFigure = oid.Open(OpenMode.ForRead)
             Using DocLock As DocumentLock = acDoc.LockDocument
                 Using DBTrans As Transaction = acDoc.Database.TransactionManager.StartTransaction
                     Dim pn As Network = DBTrans.GetObject(pnd.Item(comboPN.Text), OpenMode.ForWrite)
@@ -298,7 +299,7 @@ Public Class Pipes
                     DBTrans.Commit()
                 End Using
             End Using
-            sf.Dispose()
+            End Using
             Autodesk.AutoCAD.Internal.Utils.SetFocusToDwgView()
         End If
     End Sub

@@ -38,7 +38,7 @@ Public Class QAForm
         Dim savefolder As String = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
         Dim filetext As String = "AU Point,Code,Delta" + vbCrLf
         ' The report needs both selections, so it stops before any transaction is opened.
-        If (comboSurfaces.Text = "" Or comboPG.Text = "") Then MessageBox.Show("Please select a Surface and a Point Group.") : Exit Sub
+        If (Not sud.ContainsKey(comboSurfaces.Text) Or Not pgd.ContainsKey(comboPG.Text)) Then MessageBox.Show("Please select a Surface and a Point Group.") : Exit Sub
         Using tx As Transaction = db.TransactionManager.StartTransaction()
 
             Dim pointGroup As Autodesk.Civil.DatabaseServices.PointGroup = tx.GetObject(pgd.Item(comboPG.Text), OpenMode.ForRead)

@@ -67,10 +67,11 @@ Public Class distForm
         Dim pointGroup As Autodesk.Civil.DatabaseServices.PointGroup
 
 
-        ' The lookups below need the combo text to match a listed name exactly, or the dictionary
-        ' raises KeyNotFoundException.
-        If comboAlign.Text = "" Or comboPG.Text = "" Then
+        ' The lookups below need the combo text to match a listed name exactly; otherwise the
+        ' window stays open for a selection.
+        If Not ald.ContainsKey(comboAlign.Text) Or Not pgd.ContainsKey(comboPG.Text) Then
             MessageBox.Show("Please select an Alignment and a Point Group.")
+            Exit Sub
         Else
 
             Using trans As Transaction = db.TransactionManager.StartTransaction

@@ -447,7 +447,12 @@ Public Class TestClass
                                 ' The station is discarded; only the offset reaches the report.
                                 curalignment.StationOffset(pt.x, pt.y, sta, offset)
                                 'Get elevation
-                                Dim elev As Double = surf.FindElevationAtXY(pt.x, pt.y)
+                                ' A crossing off the surface keeps elevation 0.
+                                Dim elev As Double
+                                Try
+                                    elev = surf.FindElevationAtXY(pt.x, pt.y)
+                                Catch
+                                End Try
                                 ' Crossing rows store the surface elevation at the point, not the
                                 ' breakline's own Z, and take the default Delta of 0.
                                 qas.Add(New QAItem(offset, bltname, elev))
@@ -580,7 +585,7 @@ Public Class TestClass
 
 
         'get objs
-        Dim fdb As New Database(False, False)
+        Using fdb As New Database(False, False)
         ' A database built with False, False has no default objects; ReadDwgFile fills it from the
         ' file.
         fdb.ReadDwgFile(fname, System.IO.FileShare.Read, False, Nothing)
@@ -624,7 +629,7 @@ Public Class TestClass
         End Using
 
 
-        fdb.Dispose()
+        End Using
 
     End Sub
 
@@ -639,7 +644,7 @@ Public Class TestClass
 
         'open external drawing
 
-        Dim db As New Database(False, False) ' not build the default dictionaries
+        Using db As New Database(False, False) ' not build the default dictionaries
 
 
         Dim fname As String
@@ -650,8 +655,10 @@ Public Class TestClass
         db.ReadDwgFile(fname, System.IO.FileShare.None, True, Nothing)
 
 
+        Using exTrans As Transaction = db.TransactionManager.StartTransaction()
         Dim ex_bt As BlockTable = db.BlockTableId.GetObject(OpenMode.ForRead)
         Dim ex_btr As BlockTableRecord = ex_bt(BlockTableRecord.ModelSpace).GetObject(OpenMode.ForRead)
+        End Using
 
 
         Using acTrans As Transaction = acadb.TransactionManager.StartTransaction()
@@ -660,7 +667,7 @@ Public Class TestClass
         End Using
 
         db.Save()
-        db.Dispose()
+        End Using
 
     End Sub
 

@@ -12,7 +12,7 @@ Public Class staoffsetForm
     Protected Overrides Sub buttonCreate_Click(sender As Object, e As EventArgs)
         Dim doc As Document = Core.Application.DocumentManager.MdiActiveDocument
         Dim cDoc As CivilDocument = CivilApplication.ActiveDocument
-        If comboAlign.Text = "" Or comboPG.Text = "" Then
+        If Not ald.ContainsKey(comboAlign.Text) Or Not pgd.ContainsKey(comboPG.Text) Then
             MessageBox.Show("Please select an Alignment and a Point Group.")
             Exit Sub
         End If

@@ -84,7 +84,14 @@ Public Class AlignmentJobs
         Cad.Open(Drawing)
         Cad.Run("checkcl")
         Dim f = Cad.Form(Of C3D_CL.CheckCLForm)()
-        f.ComboBox1.Text = "CL" : f.comboPG.Text = "All" : f.txtTolerance.Text = "5"
+        f.comboPG.Text = "All" : f.txtTolerance.Text = "5"
+        Cad.Click(f.Button1)
+        f.ComboBox1.Text = "CL" : f.comboPG.Text = "Al"
+        Cad.Click(f.Button1)
+        f.comboPG.Text = "All" : f.txtTolerance.Text = "5.."
+        Cad.Click(f.Button1)
+        Assert.Equal({"Please select an Alignment and a Point Group.", "Please select an Alignment and a Point Group.", "Input invalid."}, Cad.Messages)
+        f.txtTolerance.Text = "5"
         Cad.Click(f.Button1)
         Assert.Equal({"1"}, f.ListView1.Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(2).Text))
         Dim handler = GetType(C3D_CL.CheckCLForm).GetMethod("txtTolerance_KeyPress", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
@@ -102,9 +109,10 @@ Public Class AlignmentJobs
         Cad.Run("consp")
         Dim f = Cad.Form(Of C3D_CL.distForm)()
         Cad.Click(f.buttonCreate)
-        Assert.Equal("Please select an Alignment and a Point Group.", Cad.Messages(0))
-        Cad.Run("consp")
-        f = Cad.Form(Of C3D_CL.distForm)()
+        f.comboAlign.Text = "XX" : f.comboPG.Text = "All"
+        Cad.Click(f.buttonCreate)
+        Assert.Equal({"Please select an Alignment and a Point Group.", "Please select an Alignment and a Point Group."}, Cad.Messages)
+        Assert.True(f.Visible)
         Assert.EndsWith("drawing.csv", f.txtFN.Text)
         f.comboAlign.Text = "CL" : f.comboPG.Text = "All" : f.txtFN.Text = Path.Combine(Cad.Folder, "spacing.csv")
         Cad.Click(f.buttonCreate)

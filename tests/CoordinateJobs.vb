@@ -33,6 +33,7 @@ Public Class CoordinateJobs
     Public Sub DmsToDecimalDegreesKeepsTheSign()
         Assert.Equal(48.51, C3D_CL.C3D.Commands.dmstodd("48 30 36"), 9)
         Assert.Equal(-93.51, C3D_CL.C3D.Commands.dmstodd("-93 30 36"), 9)
+        Assert.Equal(0.5, C3D_CL.C3D.Commands.dmstodd("0 30 00"), 9)
     End Sub
 
     Private Function OpenImagery(cs As String) As C3D_CL.ImageryForm
@@ -90,12 +91,29 @@ Public Class CoordinateJobs
         Assert.Equal({"/tile/18/131071/131071", "/tile/18/131071/131072"}, Cad.Saved("IMAGEDEF").Select(Function(d) d("source").Substring(d("source").IndexOf("/tile"))).OrderBy(Function(x) x))
     End Sub
 
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub FriGivesEachTileOfAColumnItsOwnImage(local As Boolean)
+        Dim f = OpenImagery("WGS84.PseudoMercator")
+        Directory.CreateDirectory(Path.Combine(Cad.Folder, "fri"))
+        f.CheckBox1.Checked = local
+        Host.Queue("0,-1", "1,1")
+        Cad.Click(f.Button1)
+        Assert.Equal(4, Cad.Saved("IMAGE").Select(Function(i) i("def")).Distinct().Count())
+        Assert.Equal(4, Cad.Saved("IMAGEDEF").Select(Function(d) d("source")).Distinct().Count())
+    End Sub
+
     <Fact>
     Public Sub FriReportsACoordinateSystemThatCannotTransform()
         Dim f = OpenImagery("LL84")
         Host.Queue("500000,5316500", "500010,5316510")
         Cad.Click(f.Button1)
-        Assert.Equal({"Coordinate System Error."}, Cad.Messages)
+        Cad.Find(f, "comboZoom").Text = ""
+        Cad.Click(f.Button1)
+        Assert.Equal(2, Cad.Messages.Count)
+        Assert.Equal("Coordinate System Error.", Cad.Messages(0))
+        Assert.True(f.Visible)
         Assert.Empty(Cad.Saved("IMAGE"))
     End Sub
 

@@ -17,6 +17,16 @@ Public Class DrawingJobs
     End Sub
 
     <Fact>
+    Public Sub MtogridDrawsOneLinePerStretchInsideAConcaveBoundary()
+        Cad.Open()
+        Cad.Run("mtogrid", "50", "0,0", "120,0", "120,100", "80,100", "80,30", "40,30", "40,100", "0,100", "esc")
+        Dim grid = Cad.Saved("POLYLINE").Where(Function(l) l("closed") = "0").Select(Function(l) l("pts")).ToList()
+        Assert.Contains("0,50,0 40,50,0", grid)
+        Assert.Contains("80,50,0 120,50,0", grid)
+        Assert.All(grid, Sub(pts) Assert.Equal(2, pts.Split(" "c).Length))
+    End Sub
+
+    <Fact>
     Public Sub MtogridAsksAgainForAWholeInterval()
         Cad.Open()
         Cad.Run("mtogrid", "2.5", "esc", "10", "0,0", "esc")
@@ -63,6 +73,22 @@ Public Class DrawingJobs
     End Sub
 
     <Fact>
+    Public Sub DbdTakesTheStartAndBearingInTheUserCoordinateSystem()
+        Cad.Open("DRAWING|cs=UTM83-15|ucs=100,200," & (Math.PI / 2).ToString("R", Globalization.CultureInfo.InvariantCulture))
+        Cad.Run("dbd")
+        Dim f = Cad.Form(Of C3D_CL.DBD)()
+        f.txtD.Text = "0" : f.txtM.Text = "0" : f.txtS.Text = "0" : f.txtDist.Text = "10"
+        f.optionNE.Checked = True : f.optionMetric.Checked = True
+        Host.Queue("10,20")
+        Cad.Click(f.buttonStart)
+        ' North in a user coordinate system turned a quarter turn is west in the world.
+        Dim l = Assert.Single(Cad.Saved("LINE"))
+        Dim s = l("start").Split(","c).Select(AddressOf DrawingFile.Num).ToArray(), e = l("end").Split(","c).Select(AddressOf DrawingFile.Num).ToArray()
+        Assert.Equal({80.0, 210.0}, {Math.Round(s(0), 6), Math.Round(s(1), 6)})
+        Assert.Equal({70.0, 210.0}, {Math.Round(e(0), 6), Math.Round(e(1), 6)})
+    End Sub
+
+    <Fact>
     Public Sub DbdRefusesBadInput()
         Cad.Open()
         Cad.Run("dbd")
@@ -71,6 +97,9 @@ Public Class DrawingJobs
         f.txtD.Text = "91" : f.txtM.Text = "0" : f.txtS.Text = "0" : f.txtDist.Text = "5"
         Cad.Click(f.buttonStart)
         f.txtD.Text = "90" : f.txtDist.Text = "-1"
+        Cad.Click(f.buttonStart)
+        f.txtDist.Text = "5"
+        Host.Queue("")
         Cad.Click(f.buttonStart)
         Assert.Equal({"Enter numeric values", "Enter valid Degrees", "Enter valid Distance"}, Cad.Messages)
         Assert.Empty(Cad.Saved("LINE"))

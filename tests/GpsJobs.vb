@@ -17,8 +17,8 @@ Public Class GpsJobs
         feeder.WaitForExit()
     End Sub
 
-    Private Shared Function Connect(port As String) As C3D_CL.GPSForm
-        Cad.Open("ALIGNMENT|handle=10|name=CL|start=0|pts=400000,5300000 600000,5300000")
+    Private Shared Function Connect(port As String, Optional cs As String = "UTM83-15") As C3D_CL.GPSForm
+        Cad.Open("DRAWING|cs=" & cs, "ALIGNMENT|handle=10|name=CL|start=0|pts=400000,5300000 600000,5300000")
         Cad.Run("gps")
         Dim f = Cad.Form(Of C3D_CL.GPSForm)()
         Cad.Find(f, "comboBox1").Text = port
@@ -34,6 +34,8 @@ Public Class GpsJobs
             Assert.Equal("UTM83-15", f.txtProj.Text)
             Assert.False(Cad.Find(f, "button1").Enabled)
             Cad.WaitFor(Function() Cad.Find(f, "textEasting").Text <> "")
+            ' The marker follows the receiver before any button is clicked.
+            Cad.WaitFor(Function() Cad.Saved("CIRCLE")(0)("center") <> "0,0,0")
             Assert.StartsWith("48.5", Cad.Find(f, "textLat").Text)
             Assert.StartsWith("-93.25", Cad.Find(f, "textLng").Text)
             CType(Cad.Find(f, "cbRecord"), CheckBox).Checked = True
@@ -61,13 +63,32 @@ Public Class GpsJobs
     End Sub
 
     <Fact>
+    Public Sub GpsTakesTheHemispheresFromTheSentence()
+        Dim feeder = Feed("-33.5,151.25")
+        Dim f = Connect("COM3", "WGS84.PseudoMercator")
+        Try
+            Cad.WaitFor(Function() Cad.Find(f, "textEasting").Text <> "")
+            Dim value = Function(box As String) DrawingFile.Num(Cad.Find(f, box).Text)
+            Assert.Equal({-33.5, 151.25}, {Math.Round(value("textLat"), 6), Math.Round(value("textLng"), 6)})
+            Assert.True(value("textEasting") > 0 AndAlso value("textNorthing") < 0)
+        Finally
+            [Stop](feeder)
+            f.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub GpsTestModeFakesPositionsNear48North93West()
         Dim feeder = Feed("40.5,-80.5")
-        Dim f = Connect("COM3")
+        ' Without a coordinate system the positions cannot be projected; the window goes on.
+        Dim f = Connect("COM3", "")
         Try
             f.cbTest.Checked = True
             Cad.WaitFor(Function() Cad.Find(f, "textLng").Text.StartsWith("-92.99"))
+            Dim first = Cad.Find(f, "textLng").Text
+            Cad.WaitFor(Function() Cad.Find(f, "textLng").Text <> first AndAlso Cad.Find(f, "textLng").Text.StartsWith("-92.99"))
             Assert.InRange(DrawingFile.Num(Cad.Find(f, "textLat").Text), 48, 48.001)
+            Assert.Equal("", Cad.Find(f, "textEasting").Text)
         Finally
             [Stop](feeder)
             f.Close()

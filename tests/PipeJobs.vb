@@ -67,11 +67,12 @@ Public Class PipeJobs
     Public Sub SizesThatAreNoNumberAndMissingChoicesAreRefused()
         Dim f = OpenPipes()
         Cad.Click(f.Button1)
+        Cad.Click(f.buttonAddSize)
         f.comboPF.SelectedItem = "Egg Pipe"
         Cad.Answers.Enqueue("600")
         Cad.Answers.Enqueue("tall")
         Cad.Click(f.buttonAddSize)
-        Assert.Equal({"Choose Pipe and Network", "An error occurred while creating new part size."}, Cad.Messages)
+        Assert.Equal({"Choose Pipe and Network", "Choose Pipe and Network", "An error occurred while creating new part size."}, Cad.Messages)
         Assert.Equal({"600 x 900 mm"}, f.comboPS.Items.Cast(Of String))
     End Sub
 End Class

@@ -28,8 +28,10 @@ Public Class SurfaceJobs
         Cad.Run("qa")
         Dim f = Cad.Form(Of C3D_CL.QAForm)()
         Cad.Click(f.Button1)
-        Assert.Equal("Please select a Surface and a Point Group.", Cad.Messages(0))
-        f.comboSurfaces.Text = "EG" : f.comboPG.Text = "All"
+        f.comboSurfaces.Text = "EG" : f.comboPG.Text = "Al"
+        Cad.Click(f.Button1)
+        Assert.Equal({"Please select a Surface and a Point Group.", "Please select a Surface and a Point Group."}, Cad.Messages)
+        f.comboPG.Text = "All"
         Dim file = Report("qa.csv")
         Cad.Click(f.Button1)
         Assert.Equal({"AU Point,Code,Delta", "1,A,0.5", "2,B,0.5", "Point 3 is not on the DTM."}, IO.File.ReadAllLines(file))
@@ -73,7 +75,20 @@ Public Class SurfaceJobs
         Assert.Equal({0, 0, 1, 2, 3, 4}, {0, 0.09, 0.12, 0.2, 0.5, 0.6}.Select(Function(d) f.GetFlag(d)))
         f.txtTol2.Text = "x"
         Cad.Click(f.Button1)
-        Assert.Equal({"Input invalid."}, Cad.Messages)
+        f.txtTol2.Text = "0.15" : f.comboSurfaces.Text = "XX" : f.comboPG.Text = "All"
+        Cad.Click(f.Button1)
+        Assert.Equal({"Input invalid.", "Please select a Surface and a Point Group."}, Cad.Messages)
+    End Sub
+
+    <Fact>
+    Public Sub PqaLeavesTheFeatureColumnsEmptyWithoutFigures()
+        Cad.Open(Drawing.Where(Function(r) Not r.StartsWith("FIGURE")).ToArray())
+        Cad.Run("pqa")
+        Dim f = Cad.Form(Of C3D_CL.PQAForm)()
+        f.comboSurfaces.Text = "EG" : f.comboPG.Text = "All"
+        Dim file = Report("pqa.csv")
+        Cad.Click(f.Button1)
+        Assert.Equal("1,A,50,50,101,100.5,0.5***,,0,0,0", IO.File.ReadAllLines(file)(6))
     End Sub
 
     <Fact>

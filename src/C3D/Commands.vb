@@ -249,7 +249,9 @@ Public Class Commands
                     ' both the vertices of the clipped grid line and the label anchors.
                     pline.IntersectWith(xline, Intersect.ExtendBoth, xplist, 0, 0)
                     Dim nline = New Polyline
-                    For Each pt In xplist
+                    ' Crossings are taken in order along the scan line and paired: a concave
+                    ' boundary gives several pairs, and each pair is one grid line inside it.
+                    For Each pt In xplist.OrderByDescending(Function(p) p.X)
                         nline.AddVertexAt(0, New Autodesk.AutoCAD.Geometry.Point2d(pt.x, pt.y), 0, 0, 0)
                         Dim gridtext As New MText
                         ' Labels carry the raw coordinate with no rounding or formatting, and sit
@@ -260,10 +262,13 @@ Public Class Commands
                         gridtext.Layer = Layer("MT-G-GRID-T")
                         Dim text1id = acBlockTblRec.AppendEntity(gridtext)
                         acTrans.AddNewlyCreatedDBObject(gridtext, True)
+                        If nline.NumberOfVertices = 2 Then
+                            nline.Layer = Layer("MT-G-GRID")
+                            Dim eplineid = acBlockTblRec.AppendEntity(nline)
+                            acTrans.AddNewlyCreatedDBObject(nline, True)
+                            nline = New Polyline
+                        End If
                     Next
-                    nline.Layer = Layer("MT-G-GRID")
-                    Dim eplineid = acBlockTblRec.AppendEntity(nline)
-                    acTrans.AddNewlyCreatedDBObject(nline, True)
                 Next
                 For i = xsel To xsel + xspa * interval + interval Step interval
                     Dim yline = New Line
@@ -272,7 +277,7 @@ Public Class Commands
                     Dim yplist = New Autodesk.AutoCAD.Geometry.Point3dCollection
                     pline.IntersectWith(yline, Intersect.ExtendBoth, yplist, 0, 0)
                     Dim nline = New Polyline
-                    For Each pt In yplist
+                    For Each pt In yplist.OrderByDescending(Function(p) p.Y)
                         nline.AddVertexAt(0, New Autodesk.AutoCAD.Geometry.Point2d(pt.x, pt.y), 0, 0, 0)
                         Dim gridtext As New MText
                         gridtext.Contents = "E " & pt.x
@@ -284,10 +289,13 @@ Public Class Commands
                         gridtext.Layer = Layer("MT-G-GRID-T")
                         Dim text1id = acBlockTblRec.AppendEntity(gridtext)
                         acTrans.AddNewlyCreatedDBObject(gridtext, True)
+                        If nline.NumberOfVertices = 2 Then
+                            nline.Layer = Layer("MT-G-GRID")
+                            Dim eplineid = acBlockTblRec.AppendEntity(nline)
+                            acTrans.AddNewlyCreatedDBObject(nline, True)
+                            nline = New Polyline
+                        End If
                     Next
-                    nline.Layer = Layer("MT-G-GRID")
-                    Dim eplineid = acBlockTblRec.AppendEntity(nline)
-                    acTrans.AddNewlyCreatedDBObject(nline, True)
                 Next
                 acTrans.Commit()
             End Using
@@ -323,6 +331,7 @@ Public Class Commands
         PEROLD.AddAllowedClass(GetType(MLeader), True)
         While True
             Using acTrans0 As Transaction = acCurDb.TransactionManager.StartTransaction
+                align = acTrans0.GetObject(alignid, OpenMode.ForRead)
                 Dim PER = acDoc.Editor.GetEntity(PEROLD)
                 ' Only Cancel ends the loop.
                 If PER.Status = PromptStatus.Cancel Then Exit While
@@ -440,10 +449,10 @@ Public Class Commands
         Dim North0, East0, Elev0 As Double
         Dim TransAlign As Alignment
         Dim CP As CogoPoint
-        Dim CPID As ObjectId
+        Dim CPID, AlignID As ObjectId
         Using acLckDoc
             Using acTrans As Transaction = acCurDb.TransactionManager.StartTransaction
-                Dim AlignID = SelectAlignment()
+                AlignID = SelectAlignment()
                 If AlignID <> Nothing Then
                     TransAlign = acTrans.GetObject(AlignID, OpenMode.ForRead)
                 Else : Exit Sub
@@ -451,6 +460,7 @@ Public Class Commands
             End Using
             max_offset = acDoc.Editor.GetDouble(New Autodesk.AutoCAD.EditorInput.PromptDoubleOptions("Enter max offset: ")).Value
             Using AliTR = acCurDb.TransactionManager.StartTransaction()
+                TransAlign = AliTR.GetObject(AlignID, OpenMode.ForRead)
                 For Each CPID In civDoc.CogoPoints
                     CP = AliTR.GetObject(CPID, OpenMode.ForWrite)
                     ' A failure on one point skips it, and the loop goes on.
@@ -480,15 +490,17 @@ Public Class Commands
         Dim acCurDb As Database = acDoc.Database
         Dim civDoc As Autodesk.Civil.ApplicationServices.CivilDocument = CivilApplication.ActiveDocument
         Dim TransAlign As Alignment
+        Dim AlignID As ObjectId
         Dim stat, ofs As Double
         Using acTrans As Transaction = acCurDb.TransactionManager.StartTransaction
-            Dim AlignID = SelectAlignment()
+            AlignID = SelectAlignment()
             If AlignID <> Nothing Then
                 TransAlign = acTrans.GetObject(AlignID, OpenMode.ForRead)
             Else : Exit Sub
             End If
         End Using
         Using AliTR = acCurDb.TransactionManager.StartTransaction()
+            TransAlign = AliTR.GetObject(AlignID, OpenMode.ForRead)
             Dim CPID As ObjectId, CP As CogoPoint
             For Each CPID In civDoc.CogoPoints
                 CP = AliTR.GetObject(CPID, OpenMode.ForWrite)
@@ -526,7 +538,7 @@ Public Class Commands
         Dim min As Integer = s(1)
         Dim sec As Double = s(2)
         Dim dd As Double
-        If deg > 0 Then dd = ((sec / 60.0) + min) / 60.0 + deg Else dd = deg - (((sec / 60.0) + min) / 60.0)
+        If Not s(0).StartsWith("-") Then dd = ((sec / 60.0) + min) / 60.0 + deg Else dd = deg - (((sec / 60.0) + min) / 60.0)
         Return dd
     End Function
 

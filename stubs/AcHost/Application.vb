@@ -31,10 +31,13 @@ Namespace Autodesk.AutoCAD.ApplicationServices
         Public ReadOnly Property Name As String
         ''' <summary>One instance per class for commands on instance methods.</summary>
         Friend ReadOnly CommandObjects As New Dictionary(Of Type, Object)
+        ''' <summary>The host's API is single-threaded: only the thread that opened the document may lock it.</summary>
+        Private ReadOnly owner As Threading.Thread = Threading.Thread.CurrentThread
         Friend Sub New(db As Database, name As String)
             Database = db : Me.Name = name : Editor = New Editor With {.Doc = Me}
         End Sub
         Public Function LockDocument() As DocumentLock
+            If Threading.Thread.CurrentThread IsNot owner Then Throw New Runtime.Exception("eLockViolation")
             Return New DocumentLock
         End Function
     End Class
@@ -178,6 +181,12 @@ Namespace Autodesk.AutoCAD.EditorInput
         Public Sub Regen()
         End Sub
 
+        Public ReadOnly Property CurrentUserCoordinateSystem As Matrix3d
+            Get
+                Return Doc.Database.Ucs
+            End Get
+        End Property
+
         Private Function Ask(prompt As String, ByRef status As PromptStatus) As String
             Dim line = AcHost.Host.ReadLine(prompt)
             If line Is Nothing OrElse line.Trim().ToLowerInvariant() = "esc" Then
@@ -260,7 +269,7 @@ Namespace Autodesk.AutoCAD.EditorInput
                     WriteMessage("Nothing selected." & vbLf)
                     Continue Do
                 End If
-                Dim t = id.Value.GetObject(OpenMode.ForRead).GetType()
+                Dim t = id.Value.Target.GetType()
                 If options.Allowed.Count = 0 OrElse options.Allowed.Any(Function(a) If(a.Value, a.Key Is t, a.Key.IsAssignableFrom(t))) Then
                     r.ObjectId = id.Value
                     Return r

@@ -39,7 +39,7 @@ Namespace Autodesk.Civil.ApplicationServices
         End Function
 
         Friend Function OfType(Of T)() As ObjectIdCollection
-            Return Live(Db.ModelSpace.Entities().Where(Function(i) TypeOf i.GetObject(OpenMode.ForRead) Is T).ToList())
+            Return Live(Db.ModelSpace.Entities().Where(Function(i) TypeOf i.Target Is T).ToList())
         End Function
 
         Public ReadOnly Property PointGroups As ObjectIdCollection
@@ -100,11 +100,13 @@ Namespace Autodesk.Civil.DatabaseServices
         Friend Udps As New Dictionary(Of String, String)
         Public ReadOnly Property Easting As Double
             Get
+                CheckOpen()
                 Return Location.X
             End Get
         End Property
         Public ReadOnly Property Northing As Double
             Get
+                CheckOpen()
                 Return Location.Y
             End Get
         End Property
@@ -130,13 +132,13 @@ Namespace Autodesk.Civil.DatabaseServices
         End Function
         Public Function GetPointByPointNumber(number As UInteger) As ObjectId
             For Each id As ObjectId In Me
-                If CType(id.GetObject(OpenMode.ForRead), CogoPoint).PointNumber = number Then Return id
+                If CType(id.Target, CogoPoint).PointNumber = number Then Return id
             Next
             Throw New ArgumentException("No point numbered " & number)
         End Function
         ''' <summary>Adds a point numbered one past the highest number in the drawing.</summary>
         Public Function Add(location As Point3d, rawDescription As String) As ObjectId
-            Dim nums = Doc.OfType(Of CogoPoint)().Select(Function(i) CType(i.GetObject(OpenMode.ForRead), CogoPoint).PointNumber)
+            Dim nums = Doc.OfType(Of CogoPoint)().Select(Function(i) CType(i.Target, CogoPoint).PointNumber)
             Dim p As New CogoPoint With {.Location = location, .RawDescription = rawDescription, .PointNumber = If(nums.Any(), nums.Max() + 1UI, 1UI)}
             Return Doc.Db.ModelSpace.AppendEntity(p)
         End Function
@@ -149,7 +151,7 @@ Namespace Autodesk.Civil.DatabaseServices
         Friend Rule As String
         Private numbers As UInteger() = {}
         Public Sub Update()
-            Dim all = Database.Civil.OfType(Of CogoPoint)().Select(Function(i) CType(i.GetObject(OpenMode.ForRead), CogoPoint).PointNumber)
+            Dim all = Database.Civil.OfType(Of CogoPoint)().Select(Function(i) CType(i.Target, CogoPoint).PointNumber)
             numbers = all.Where(Function(n) Matches(n)).OrderBy(Function(n) n).ToArray()
         End Sub
         Private Function Matches(n As UInteger) As Boolean
@@ -211,6 +213,7 @@ Namespace Autodesk.Civil.DatabaseServices
 
         ''' <summary>Offset is positive right of the direction of travel; beyond either end throws.</summary>
         Public Sub StationOffset(easting As Double, northing As Double, ByRef station As Double, ByRef offset As Double)
+            CheckOpen()
             Dim bestD = Double.MaxValue, beyond = True
             For i = 0 To Points.Count - 2
                 Dim a = Points(i), b = Points(i + 1)
@@ -231,6 +234,7 @@ Namespace Autodesk.Civil.DatabaseServices
 
         ''' <summary>The point at a station and offset, and the direction there clockwise from north.</summary>
         Public Sub PointLocation(station As Double, offset As Double, tolerance As Double, ByRef easting As Double, ByRef northing As Double, ByRef bearing As Double)
+            CheckOpen()
             Dim i = 0
             While i < Points.Count - 2 AndAlso station > StationAt(i + 1)
                 i += 1
@@ -245,6 +249,7 @@ Namespace Autodesk.Civil.DatabaseServices
         End Sub
 
         Public Function GetStationStringWithEquations(rawStation As Double) As String
+            CheckOpen()
             Dim s = Math.Round(rawStation, 2)
             Dim km = Math.Floor(s / 1000)
             Return km & "+" & (s - km * 1000).ToString("000.00", Globalization.CultureInfo.InvariantCulture)
@@ -281,7 +286,7 @@ Namespace Autodesk.Civil.DatabaseServices
         ''' <summary>Adds the vertices of the given curves to the surface as one operation.</summary>
         Public Function AddStandardBreaklines(entities As ObjectIdCollection, midOrdinateDistance As Double, maximumDistance As Double, weedingDistance As Double, weedingAngle As Double) As SurfaceOperationAddBreakline
             For Each id In entities
-                Surface.Points.AddRange(CType(id.GetObject(OpenMode.ForRead), Curve).Vertices())
+                Surface.Points.AddRange(CType(id.Target, Curve).Vertices())
             Next
             Surface.Triangles = Nothing
             Dim op As New SurfaceOperationAddBreakline
@@ -344,7 +349,7 @@ Namespace Autodesk.Civil.DatabaseServices
         ''' <summary>An empty name or one that a surface already has is refused.</summary>
         Public Shared Function Create(db As Database, surfaceName As String) As ObjectId
             Dim doc = ApplicationServices.CivilApplication.ActiveDocument
-            If String.IsNullOrEmpty(surfaceName) OrElse doc.GetSurfaceIds().Any(Function(i) CType(i.GetObject(OpenMode.ForRead), Surface).Name = surfaceName) Then
+            If String.IsNullOrEmpty(surfaceName) OrElse doc.GetSurfaceIds().Any(Function(i) CType(i.Target, Surface).Name = surfaceName) Then
                 Throw New ArgumentException("Invalid surface name")
             End If
             Return db.ModelSpace.AppendEntity(New TinSurface With {.Name = surfaceName})
@@ -419,7 +424,7 @@ Namespace Autodesk.Civil.DatabaseServices
         Friend Network As Network, Family As PartFamily, Size As PartSize
         Friend Segment As LineSegment3d
         Friend Overrides Function Record() As String
-            Dim al = If(RefAlignmentId.IsNull, "", CType(RefAlignmentId.GetObject(OpenMode.ForRead), Alignment).Name)
+            Dim al = If(RefAlignmentId.IsNull, "", CType(RefAlignmentId.Target, Alignment).Name)
             Return "PIPE|network=" & Network.Name & "|family=" & Family.Name & "|size=" & Size.Name & "|start=" & P(Segment.StartPoint) &
                 "|end=" & P(Segment.EndPoint) & "|alignment=" & al & "|desc=" & Description
         End Function
@@ -430,7 +435,7 @@ Namespace Autodesk.Civil.DatabaseServices
         Public Property Name As String
         ''' <summary>An empty name or one that a network already has is refused.</summary>
         Public Shared Function Create(doc As ApplicationServices.CivilDocument, networkName As String) As ObjectId
-            If String.IsNullOrEmpty(networkName) OrElse doc.GetPipeNetworkIds().Any(Function(i) CType(i.GetObject(OpenMode.ForRead), Network).Name = networkName) Then
+            If String.IsNullOrEmpty(networkName) OrElse doc.GetPipeNetworkIds().Any(Function(i) CType(i.Target, Network).Name = networkName) Then
                 Throw New ArgumentException("Invalid network name")
             End If
             Dim id = doc.Db.Add(New Network With {.Name = networkName})
@@ -438,7 +443,7 @@ Namespace Autodesk.Civil.DatabaseServices
             Return id
         End Function
         Public Sub AddLinePipe(partFamilyId As ObjectId, partSizeId As ObjectId, line As LineSegment3d, ByRef newPipeId As ObjectId, applyRules As Boolean)
-            Dim p As New Pipe With {.Network = Me, .Family = partFamilyId.GetObject(OpenMode.ForRead), .Size = partSizeId.GetObject(OpenMode.ForRead), .Segment = line}
+            Dim p As New Pipe With {.Network = Me, .Family = partFamilyId.Target, .Size = partSizeId.Target, .Segment = line}
             newPipeId = Database.ModelSpace.AppendEntity(p)
         End Sub
         Friend Overrides Function Record() As String

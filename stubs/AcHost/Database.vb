@@ -35,15 +35,23 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Property
         Public ReadOnly Property ObjectClass As RXClass
             Get
-                Return RXObject.GetClass(GetObject(OpenMode.ForRead).GetType())
+                Return RXObject.GetClass(Target.GetType())
             End Get
         End Property
+        ''' <summary>The object itself, for the stand-in's own use.</summary>
+        Friend ReadOnly Property Target As DBObject
+            Get
+                If IsNull OrElse Not Db.Objects.ContainsKey(Handle) Then Throw New Exception("eNullObjectId")
+                Return Db.Objects(Handle)
+            End Get
+        End Property
+        ''' <summary>Opens the object in the database's top transaction; with none, this throws.</summary>
         Public Function GetObject(mode As OpenMode) As DBObject
-            If IsNull OrElse Not Db.Objects.ContainsKey(Handle) Then Throw New Exception("eNullObjectId")
-            Return Db.Objects(Handle)
+            If Not IsNull AndAlso Db.TransactionManager.Stack.Count = 0 Then Throw New Exception("eNoActiveTransactions")
+            Return If(IsNull, Target, Db.TransactionManager.Stack.Last().GetObject(Me, mode))
         End Function
         Public Function Open(mode As OpenMode) As DBObject
-            Return GetObject(mode)
+            Return Target
         End Function
         Public Shared Operator =(a As ObjectId, b As ObjectId) As Boolean
             Return a.Db Is b.Db AndAlso a.Handle = b.Handle
@@ -74,6 +82,11 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Implements IDisposable
         Public Property ObjectId As ObjectId
         Public Property OwnerId As ObjectId
+        ''' <summary>Open transactions holding this object; once it was opened and all have ended, it is closed.</summary>
+        Friend Holders As Integer, WasOpened As Boolean
+        Friend Sub CheckOpen()
+            If WasOpened AndAlso Holders = 0 Then Throw New Exception("eNotOpenForRead")
+        End Sub
         Public ReadOnly Property Database As Database
             Get
                 Return ObjectId.Db
@@ -98,6 +111,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend NextHandle As Long = 1
         Friend CivilDoc As CivilDocument
         Friend Cs As String = ""
+        Friend Ucs As Geometry.Matrix3d
         Friend View As ViewTableRecord
         Public Property Filename As String = ""
         Public ReadOnly Property TransactionManager As New TransactionManager
@@ -124,7 +138,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             NamedObjectsDictionaryId = Add(New DBDictionary, -5)
             LayoutDictionaryId = Add(New DBDictionary, -6)
             ModelSpace.DrawOrderTableId = Add(New DrawOrderTable With {.Owner = ModelSpace}, -7)
-            CType(NamedObjectsDictionaryId.GetObject(OpenMode.ForWrite), DBDictionary).SetAt("ACAD_LAYOUT", LayoutDictionaryId.GetObject(OpenMode.ForRead))
+            CType(NamedObjectsDictionaryId.Target, DBDictionary).SetAt("ACAD_LAYOUT", LayoutDictionaryId.Target)
             If buildDefaultDrawing Then AcHost.DrawingFile.AddDefaults(Me)
         End Sub
 
@@ -161,11 +175,11 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         ''' <summary>Copies entities into the owner record of the target drawing.</summary>
         Public Sub WblockCloneObjects(ids As ObjectIdCollection, ownerId As ObjectId, mapping As IdMapping, cloning As DuplicateRecordCloning, deferTranslation As Boolean)
-            Dim owner As BlockTableRecord = ownerId.GetObject(OpenMode.ForWrite)
+            Dim owner As BlockTableRecord = ownerId.Target
             Dim target As Database = ownerId.Db
-            Dim layers As LayerTable = target.LayerTableId.GetObject(OpenMode.ForWrite)
+            Dim layers As LayerTable = target.LayerTableId.Target
             For Each id In ids
-                Dim ent As Entity = id.GetObject(OpenMode.ForRead)
+                Dim ent As Entity = id.Target
                 Dim rec As String = ent.Record()
                 If rec Is Nothing Then Continue For
                 If Not layers.Has(ent.Layer) Then layers.Add(New LayerTableRecord With {.Name = ent.Layer})
@@ -205,11 +219,21 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Implements IDisposable
         Friend Manager As TransactionManager
         Friend Added As New List(Of DBObject)
+        Private ReadOnly Opened As New HashSet(Of DBObject)
         Private done As Boolean
 
         Public Function GetObject(id As ObjectId, mode As OpenMode, Optional openErased As Boolean = False) As DBObject
-            Return id.GetObject(mode)
+            Dim o = id.Target
+            If Opened.Add(o) Then o.Holders += 1 : o.WasOpened = True
+            Return o
         End Function
+
+        ''' <summary>Hands the opened objects to the enclosing transaction, or closes them.</summary>
+        Private Sub Release(parent As Transaction)
+            For Each o In Opened
+                If parent Is Nothing OrElse Not parent.Opened.Add(o) Then o.Holders -= 1
+            Next
+        End Sub
 
         Public Sub AddNewlyCreatedDBObject(obj As DBObject, add As Boolean)
             Manager.Db.Add(obj)
@@ -219,12 +243,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             done = True
             Manager.Stack.Remove(Me)
             If Manager.Stack.Count > 0 Then Manager.Stack.Last().Added.AddRange(Added)
+            Release(Manager.Stack.LastOrDefault())
         End Sub
 
         Public Sub Abort()
             If done Then Return
             done = True
             Manager.Stack.Remove(Me)
+            Release(Nothing)
             For Each o In Added
                 Manager.Db.Objects.Remove(o.ObjectId.Handle)
             Next

@@ -47,16 +47,16 @@ Namespace AcHost
         End Function
 
         Friend Shared Sub AddDefaults(db As Database)
-            Dim lt As LayerTable = db.LayerTableId.GetObject(OpenMode.ForWrite)
+            Dim lt As LayerTable = db.LayerTableId.Target
             If Not lt.Has("0") Then lt.Add(New LayerTableRecord With {.Name = "0"})
-            Dim ts As TextStyleTable = db.TextStyleTableId.GetObject(OpenMode.ForWrite)
+            Dim ts As TextStyleTable = db.TextStyleTableId.Target
             If Not ts.Has("Standard") Then ts.Add(New TextStyleTableRecord With {.Name = "Standard"})
-            Dim lay As DBDictionary = db.LayoutDictionaryId.GetObject(OpenMode.ForWrite)
+            Dim lay As DBDictionary = db.LayoutDictionaryId.Target
             If Not lay.Contains("Model") Then lay.SetAt("Model", New Layout With {.Name = "Model"})
         End Sub
 
         Private Shared Function Named(Of T As DBObject)(ids As IEnumerable(Of ObjectId), name As String, getName As Func(Of T, String)) As T
-            Return ids.Select(Function(i) CType(i.GetObject(OpenMode.ForRead), T)).First(Function(o) getName(o) = name)
+            Return ids.Select(Function(i) CType(i.Target, T)).First(Function(o) getName(o) = name)
         End Function
 
         Public Shared Sub Load(db As Database, path As String)
@@ -74,7 +74,7 @@ Namespace AcHost
             Next
             AddDefaults(db)
             For Each g In db.Civil().PointGroups
-                CType(g.GetObject(OpenMode.ForRead), PointGroup).Update()
+                CType(g.Target, PointGroup).Update()
             Next
         End Sub
 
@@ -87,20 +87,23 @@ Namespace AcHost
             Dim g = Function(k As String) If(f.ContainsKey(k), f(k), "")
             Dim d = Function(k As String) If(f.ContainsKey(k), Num(f(k)), 0.0)
             Dim h = If(f.ContainsKey("handle"), CLng(f("handle")), 0L)
-            Dim families = Function() civ.PartsListIds.SelectMany(Function(i) CType(i.GetObject(OpenMode.ForRead), PartsList).Families)
+            Dim families = Function() civ.PartsListIds.SelectMany(Function(i) CType(i.Target, PartsList).Families)
             Dim obj As DBObject = Nothing
             Dim ent As Entity = Nothing
             Select Case f("kind")
-                Case "DRAWING" : db.Cs = g("cs")
+                Case "DRAWING"
+                    db.Cs = g("cs")
+                    Dim u = If(TryPoint(g("ucs")), New Point3d(0, 0, 0))
+                    db.Ucs = New Matrix3d(New Point2d(u.X, u.Y), u.Z)
                 Case "LAYER", "TEXTSTYLE"
                     Dim rec As SymbolTableRecord = If(f("kind") = "LAYER", New LayerTableRecord, CType(New TextStyleTableRecord, SymbolTableRecord))
                     rec.Name = g("name")
                     db.Add(rec, h)
-                    CType(If(f("kind") = "LAYER", db.LayerTableId, db.TextStyleTableId).GetObject(OpenMode.ForWrite), SymbolTable).Add(rec)
+                    CType(If(f("kind") = "LAYER", db.LayerTableId, db.TextStyleTableId).Target, SymbolTable).Add(rec)
                 Case "LAYOUT"
                     obj = New Layout With {.Name = g("name")}
                     db.Add(obj, h)
-                    CType(db.LayoutDictionaryId.GetObject(OpenMode.ForWrite), DBDictionary).SetAt(g("name"), obj)
+                    CType(db.LayoutDictionaryId.Target, DBDictionary).SetAt(g("name"), obj)
                 Case "UDP" : civ.PointUDPs.Add(New UDPString With {.Name = g("name")})
                 Case "POINTGROUP" : civ.GroupIds.Add(db.Add(New PointGroup With {.Name = g("name"), .Rule = g("numbers")}, h))
                 Case "PARTSLIST" : civ.PartsListIds.Add(db.Add(New PartsList With {.Name = g("name")}, h))
@@ -120,7 +123,7 @@ Namespace AcHost
                     db.Add(obj, h)
                     Dim dict = RasterImageDef.GetImageDictionary(db)
                     If dict.IsNull Then dict = RasterImageDef.CreateImageDictionary(db)
-                    CType(dict.GetObject(OpenMode.ForWrite), DBDictionary).SetAt(g("key"), obj)
+                    CType(dict.Target, DBDictionary).SetAt(g("key"), obj)
                 Case "VIEW"
                     Dim c = TryPoint(g("center")).Value
                     db.View = New ViewTableRecord With {.CenterPoint = New Point2d(c.X, c.Y), .Width = d("width"), .Height = d("height")}
@@ -148,7 +151,7 @@ Namespace AcHost
                 Case "MTEXT"
                     Dim t As New MText With {.Location = TryPoint(g("at")).Value, .Contents = g("text"), .Height = d("height"), .TextHeight = d("textheight"), .Rotation = d("rotation")}
                     If f.ContainsKey("attach") Then t.Attachment = [Enum].Parse(GetType(AttachmentPoint), f("attach"))
-                    If f.ContainsKey("style") Then t.TextStyleId = CType(db.TextStyleTableId.GetObject(OpenMode.ForRead), TextStyleTable)(f("style"))
+                    If f.ContainsKey("style") Then t.TextStyleId = CType(db.TextStyleTableId.Target, TextStyleTable)(f("style"))
                     ent = t
                 Case "TEXT" : ent = New DBText With {.Position = TryPoint(g("at")).Value, .TextString = g("text"), .Height = d("height"), .Rotation = d("rotation")}
                 Case "LEADER"
@@ -157,7 +160,7 @@ Namespace AcHost
                     ent = l
                 Case "MLEADER" : ent = New MLeader With {.MText = New MText With {.Location = TryPoint(g("at")).Value, .Contents = g("text"), .Rotation = d("rotation")}}
                 Case "IMAGE"
-                    Dim dict As DBDictionary = RasterImageDef.GetImageDictionary(db).GetObject(OpenMode.ForRead)
+                    Dim dict As DBDictionary = RasterImageDef.GetImageDictionary(db).Target
                     Dim o = TryPoint(g("origin")).Value, u = TryPoint(g("u")).Value, v = TryPoint(g("v")).Value
                     ent = New RasterImage With {.ImageDefId = dict.GetAt(g("def")), .Rotation = d("rotation"),
                         .Orientation = New CoordinateSystem3d(o, New Vector3d(u.X, u.Y, 0), New Vector3d(v.X, v.Y, 0))}
@@ -187,13 +190,13 @@ Namespace AcHost
         ''' <summary>Writes every object with its handle, model-space entities in draw order.</summary>
         Public Shared Sub Save(db As Database, path As String)
             Dim civ = db.Civil()
-            Dim out As New List(Of String) From {"DRAWING|cs=" & db.Cs}
-            Dim objs = Function(ids As IEnumerable) ids.Cast(Of ObjectId)().Select(Function(i) i.GetObject(OpenMode.ForRead))
-            out.AddRange(objs(db.LayerTableId.GetObject(OpenMode.ForRead)).Select(Function(o) Line(o)))
-            out.AddRange(objs(db.TextStyleTableId.GetObject(OpenMode.ForRead)).Select(Function(o) Line(o)))
-            Dim dictIds = Function(id As ObjectId) CType(id.GetObject(OpenMode.ForRead), DBDictionary).GetEnumerator()
+            Dim out As New List(Of String) From {"DRAWING|cs=" & db.Cs & "|ucs=" & Autodesk.AutoCAD.DatabaseServices.Entity.P(New Point3d(db.Ucs.Origin.X, db.Ucs.Origin.Y, db.Ucs.Angle))}
+            Dim objs = Function(ids As IEnumerable) ids.Cast(Of ObjectId)().Select(Function(i) i.Target)
+            out.AddRange(objs(db.LayerTableId.Target).Select(Function(o) Line(o)))
+            out.AddRange(objs(db.TextStyleTableId.Target).Select(Function(o) Line(o)))
+            Dim dictIds = Function(id As ObjectId) CType(id.Target, DBDictionary).GetEnumerator()
             Dim e = dictIds(db.LayoutDictionaryId)
-            While e.MoveNext() : out.Add(Line(e.Current.Value.GetObject(OpenMode.ForRead))) : End While
+            While e.MoveNext() : out.Add(Line(e.Current.Value.Target)) : End While
             out.AddRange(civ.PointUDPs.Select(Function(u) "UDP|name=" & u.Name))
             out.AddRange(objs(civ.PointGroups).Select(Function(o) Line(o)))
             For Each pl As PartsList In objs(civ.Styles.PartsListSet)
@@ -207,7 +210,7 @@ Namespace AcHost
             Dim imgDict = RasterImageDef.GetImageDictionary(db)
             If Not imgDict.IsNull Then
                 e = dictIds(imgDict)
-                While e.MoveNext() : out.Add(Line(e.Current.Value.GetObject(OpenMode.ForRead))) : End While
+                While e.MoveNext() : out.Add(Line(e.Current.Value.Target)) : End While
             End If
             For Each ent As Entity In objs(db.ModelSpace.Entities())
                 If ent.Record() IsNot Nothing Then out.Add(Line(ent, "|layer=" & ent.Layer & Database.ColorField(ent)))

@@ -197,6 +197,11 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Sub AddVertexAt(index As Integer, pt As Point2d, bulge As Double, startWidth As Double, endWidth As Double)
             Points.Insert(index, pt)
         End Sub
+        Public ReadOnly Property NumberOfVertices As Integer
+            Get
+                Return Points.Count
+            End Get
+        End Property
         Friend Overrides ReadOnly Property IsClosed As Boolean
             Get
                 Return Closed
@@ -236,7 +241,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Property Attachment As AttachmentPoint = AttachmentPoint.TopLeft
         Public Property TextStyleId As ObjectId
         Friend Overrides Function Record() As String
-            Dim style = If(TextStyleId.IsNull, "", "|style=" & CType(TextStyleId.GetObject(OpenMode.ForRead), SymbolTableRecord).Name)
+            Dim style = If(TextStyleId.IsNull, "", "|style=" & CType(TextStyleId.Target, SymbolTableRecord).Name)
             Return "MTEXT|at=" & P(Location) & "|text=" & Contents & "|height=" & N(Height) & "|textheight=" & N(TextHeight) &
                 "|rotation=" & N(Rotation) & "|attach=" & Attachment.ToString() & style
         End Function
@@ -293,12 +298,12 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Bytes As Byte()
 
         Public Shared Function GetImageDictionary(db As Database) As ObjectId
-            Dim nod As DBDictionary = db.NamedObjectsDictionaryId.GetObject(OpenMode.ForRead)
+            Dim nod As DBDictionary = db.NamedObjectsDictionaryId.Target
             Return If(nod.Contains("ACAD_IMAGE_DICT"), nod.GetAt("ACAD_IMAGE_DICT"), ObjectId.Null)
         End Function
 
         Public Shared Function CreateImageDictionary(db As Database) As ObjectId
-            Dim nod As DBDictionary = db.NamedObjectsDictionaryId.GetObject(OpenMode.ForWrite)
+            Dim nod As DBDictionary = db.NamedObjectsDictionaryId.Target
             Return nod.SetAt("ACAD_IMAGE_DICT", New DBDictionary)
         End Function
 
@@ -320,7 +325,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Overrides Sub [Erase]()
             Dim ms = Database.ModelSpace
             For Each id In ms.Entities()
-                Dim img = TryCast(id.GetObject(OpenMode.ForRead), RasterImage)
+                Dim img = TryCast(id.Target, RasterImage)
                 If img IsNot Nothing AndAlso img.ImageDefId = ObjectId Then img.Erase()
             Next
             MyBase.Erase()
@@ -343,7 +348,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
         Friend Overrides Function Record() As String
             Dim o = Orientation
-            Return "IMAGE|def=" & CType(ImageDefId.GetObject(OpenMode.ForRead), RasterImageDef).Key & "|origin=" & P(o.Origin) &
+            Return "IMAGE|def=" & CType(ImageDefId.Target, RasterImageDef).Key & "|origin=" & P(o.Origin) &
                 "|u=" & N(o.Xaxis.X) & "," & N(o.Xaxis.Y) & "|v=" & N(o.Yaxis.X) & "," & N(o.Yaxis.Y) & "|rotation=" & N(Rotation)
         End Function
     End Class

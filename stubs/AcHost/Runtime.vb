@@ -62,6 +62,18 @@ Namespace Autodesk.AutoCAD.Geometry
         Public Sub New(x As Double, y As Double, z As Double)
             Me.X = x : Me.Y = y : Me.Z = z
         End Sub
+        Public Function TransformBy(m As Matrix3d) As Point3d
+            Dim c = Math.Cos(m.Angle), s = Math.Sin(m.Angle)
+            Return New Point3d(m.Origin.X + X * c - Y * s, m.Origin.Y + X * s + Y * c, Z)
+        End Function
+    End Structure
+
+    ''' <summary>A user coordinate system's transform to world, in plan: turn by Angle about Z, then move to Origin.</summary>
+    Public Structure Matrix3d
+        Friend ReadOnly Origin As Point2d, Angle As Double
+        Friend Sub New(origin As Point2d, angle As Double)
+            Me.Origin = origin : Me.Angle = angle
+        End Sub
     End Structure
 
     Public Structure Vector3d
