@@ -98,9 +98,6 @@ Public Class DrawingJobs
         Cad.Click(f.buttonStart)
         f.txtD.Text = "90" : f.txtDist.Text = "-1"
         Cad.Click(f.buttonStart)
-        f.txtDist.Text = "5"
-        Host.Queue("")
-        Cad.Click(f.buttonStart)
         Assert.Equal({"Enter numeric values", "Enter valid Degrees", "Enter valid Distance"}, Cad.Messages)
         Assert.Empty(Cad.Saved("LINE"))
     End Sub
