@@ -47,8 +47,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Property
         ''' <summary>Opens the object in the database's top transaction; with none, this throws.</summary>
         Public Function GetObject(mode As OpenMode) As DBObject
-            If Not IsNull AndAlso Db.TransactionManager.Stack.Count = 0 Then Throw New Exception("eNoActiveTransactions")
-            Return If(IsNull, Target, Db.TransactionManager.Stack.Last().GetObject(Me, mode))
+            If IsNull Then Return Target ' throws eNullObjectId
+            Dim stack = Db.TransactionManager.Stack
+            If stack.Count = 0 Then Throw New Exception("eNoActiveTransactions")
+            Return stack.Last().GetObject(Me, mode)
         End Function
         Public Function Open(mode As OpenMode) As DBObject
             Return Target
