@@ -192,25 +192,23 @@ Public Class Commands
         'ask pick points
         Dim pline = New Polyline
         Dim pr As PromptPointResult = acDoc.Editor.GetPoint(New Autodesk.AutoCAD.EditorInput.PromptPointOptions("Start Point:"))
-        Dim pperev As Point3d = pr.Value
+        Dim pprev As Point3d = pr.Value
         ' Vertices are inserted at index 0, so the boundary is stored in reverse pick order.
         ' Closing it later makes that order irrelevant to the extents and crossings.
         If pr.Status = PromptStatus.OK Then pline.AddVertexAt(0, New Autodesk.AutoCAD.Geometry.Point2d(pr.Value.X, pr.Value.Y), 0, 0, 0) Else Exit Sub
         ' The boundary is shown as a transient while picking and updated after each vertex. It is
         ' erased once the transaction is done.
         Autodesk.AutoCAD.GraphicsInterface.TransientManager.CurrentTransientManager.AddTransient(pline, Autodesk.AutoCAD.GraphicsInterface.TransientDrawingMode.DirectShortTerm, 0, New Autodesk.AutoCAD.Geometry.IntegerCollection())
-        Dim ppco As Point3d = pr.Value
         While True
             Dim pops As New Autodesk.AutoCAD.EditorInput.PromptPointOptions("Next Point (Esc to end):")
             pops.UseBasePoint = True
             ' Each prompt rubber-bands from the last picked point.
-            pops.BasePoint = pperev
+            pops.BasePoint = pprev
             pr = acDoc.Editor.GetPoint(pops)
-            pperev = pr.Value
+            pprev = pr.Value
             If pr.Status = PromptStatus.OK Then
                 pline.AddVertexAt(0, New Autodesk.AutoCAD.Geometry.Point2d(pr.Value.X, pr.Value.Y), 0, 0, 0)
                 Autodesk.AutoCAD.GraphicsInterface.TransientManager.CurrentTransientManager.UpdateTransient(pline, New Autodesk.AutoCAD.Geometry.IntegerCollection())
-                ppco = pr.Value
             Else
                 Exit While
             End If
@@ -223,7 +221,7 @@ Public Class Commands
                 Dim acBlockTbl As BlockTable, acBlockTblRec As BlockTableRecord
                 acBlockTbl = acTrans.GetObject(acCurDb.BlockTableId, OpenMode.ForRead)
                 acBlockTblRec = acTrans.GetObject(acBlockTbl(BlockTableRecord.ModelSpace), OpenMode.ForWrite)
-                Dim plineid = acBlockTblRec.AppendEntity(pline)
+                acBlockTblRec.AppendEntity(pline)
                 acTrans.AddNewlyCreatedDBObject(pline, True)
                 'x is east, y is north
                 Dim xmax = pline.GeometricExtents.MaxPoint.X
@@ -260,11 +258,11 @@ Public Class Commands
                         gridtext.Location = New Point3d(pt.x, pt.y + 1, pt.z)
                         gridtext.Attachment = AttachmentPoint.BottomCenter
                         gridtext.Layer = Layer("MT-G-GRID-T")
-                        Dim text1id = acBlockTblRec.AppendEntity(gridtext)
+                        acBlockTblRec.AppendEntity(gridtext)
                         acTrans.AddNewlyCreatedDBObject(gridtext, True)
                         If nline.NumberOfVertices = 2 Then
                             nline.Layer = Layer("MT-G-GRID")
-                            Dim eplineid = acBlockTblRec.AppendEntity(nline)
+                            acBlockTblRec.AppendEntity(nline)
                             acTrans.AddNewlyCreatedDBObject(nline, True)
                             nline = New Polyline
                         End If
@@ -287,11 +285,11 @@ Public Class Commands
                         gridtext.Location = New Point3d(pt.x - 1, pt.y, pt.z)
                         gridtext.Rotation = (Math.PI / 2)
                         gridtext.Layer = Layer("MT-G-GRID-T")
-                        Dim text1id = acBlockTblRec.AppendEntity(gridtext)
+                        acBlockTblRec.AppendEntity(gridtext)
                         acTrans.AddNewlyCreatedDBObject(gridtext, True)
                         If nline.NumberOfVertices = 2 Then
                             nline.Layer = Layer("MT-G-GRID")
-                            Dim eplineid = acBlockTblRec.AppendEntity(nline)
+                            acBlockTblRec.AppendEntity(nline)
                             acTrans.AddNewlyCreatedDBObject(nline, True)
                             nline = New Polyline
                         End If
@@ -322,17 +320,17 @@ Public Class Commands
             Else : Exit Sub
             End If
         End Using
-        Dim offset, station, elevation, northing, easting As Double
-        Dim PEROLD As New Autodesk.AutoCAD.EditorInput.PromptEntityOptions("Choose Object:")
-        PEROLD.SetRejectMessage("Not a valid object...")
-        PEROLD.AddAllowedClass(GetType(CogoPoint), True)
-        PEROLD.AddAllowedClass(GetType(MText), True)
-        PEROLD.AddAllowedClass(GetType(DBText), True)
-        PEROLD.AddAllowedClass(GetType(MLeader), True)
+        Dim offset, station, bearing, northing, easting As Double
+        Dim PEO As New Autodesk.AutoCAD.EditorInput.PromptEntityOptions("Choose Object:")
+        PEO.SetRejectMessage("Not a valid object...")
+        PEO.AddAllowedClass(GetType(CogoPoint), True)
+        PEO.AddAllowedClass(GetType(MText), True)
+        PEO.AddAllowedClass(GetType(DBText), True)
+        PEO.AddAllowedClass(GetType(MLeader), True)
         While True
             Using acTrans0 As Transaction = acCurDb.TransactionManager.StartTransaction
                 align = acTrans0.GetObject(alignid, OpenMode.ForRead)
-                Dim PER = acDoc.Editor.GetEntity(PEROLD)
+                Dim PER = acDoc.Editor.GetEntity(PEO)
                 ' Only Cancel ends the loop.
                 If PER.Status = PromptStatus.Cancel Then Exit While
                 Dim objidP As ObjectId = PER.ObjectId
@@ -346,10 +344,10 @@ Public Class Commands
                         align.StationOffset(mleader.MText.Location.X, mleader.MText.Location.Y, station, offset)
                         ' Only the last output is used, as an angle in radians, and the rotation
                         ' becomes PI/2 minus it. The returned coordinates are ignored.
-                        align.PointLocation(station, offset, 0, northing, easting, elevation)
+                        align.PointLocation(station, offset, 0, easting, northing, bearing)
                         Dim ntxt As MText
                         ntxt = mleader.MText
-                        ntxt.Rotation = (Math.PI / 2) - elevation
+                        ntxt.Rotation = (Math.PI / 2) - bearing
                         mleader.MText = ntxt
                     Catch
                     End Try
@@ -357,25 +355,25 @@ Public Class Commands
                     Dim cogo As CogoPoint = acTrans0.GetObject(PER.ObjectId, OpenMode.ForWrite)
                     Try
                         align.StationOffset(cogo.Easting, cogo.Northing, station, offset)
-                        align.PointLocation(station, offset, 0, northing, easting, elevation)
-                        cogo.LabelRotation = (Math.PI / 2) - elevation
-                        cogo.MarkerRotation = (Math.PI / 2) - elevation
+                        align.PointLocation(station, offset, 0, easting, northing, bearing)
+                        cogo.LabelRotation = (Math.PI / 2) - bearing
+                        cogo.MarkerRotation = (Math.PI / 2) - bearing
                     Catch
                     End Try
                 ElseIf objname = "MTEXT" Then
                     Dim text As MText = acTrans0.GetObject(PER.ObjectId, OpenMode.ForWrite)
                     Try
                         align.StationOffset(text.Location.X, text.Location.Y, station, offset)
-                        align.PointLocation(station, offset, 0, northing, easting, elevation)
-                        text.Rotation = (Math.PI / 2) - elevation
+                        align.PointLocation(station, offset, 0, easting, northing, bearing)
+                        text.Rotation = (Math.PI / 2) - bearing
                     Catch
                     End Try
                 ElseIf objname = "TEXT" Then
                     Dim text As DBText = acTrans0.GetObject(PER.ObjectId, OpenMode.ForWrite)
                     Try
                         align.StationOffset(text.Position.X, text.Position.Y, station, offset)
-                        align.PointLocation(station, offset, 0, northing, easting, elevation)
-                        text.Rotation = (Math.PI / 2) - elevation
+                        align.PointLocation(station, offset, 0, easting, northing, bearing)
+                        text.Rotation = (Math.PI / 2) - bearing
                     Catch
                     End Try
                 End If
@@ -446,7 +444,7 @@ Public Class Commands
         Dim civDoc As Autodesk.Civil.ApplicationServices.CivilDocument = CivilApplication.ActiveDocument
         Dim acLckDoc As DocumentLock = acDoc.LockDocument()
         Dim max_offset, ofs, stat As Double
-        Dim North0, East0, Elev0 As Double
+        Dim North0, East0, Bearing0 As Double
         Dim TransAlign As Alignment
         Dim CP As CogoPoint
         Dim CPID, AlignID As ObjectId
@@ -469,9 +467,9 @@ Public Class Commands
                         ' Both bounds are strict: with a maximum of 10, offsets of 9.99 and -9.99
                         ' are rotated but 10 is not. A zero or negative maximum rotates nothing.
                         If ofs < (max_offset) And ofs > (max_offset * -1) Then
-                            TransAlign.PointLocation(stat, ofs, 0, North0, East0, Elev0)
-                            CP.LabelRotation = (Math.PI / 2) - Elev0
-                            CP.MarkerRotation = (Math.PI / 2) - Elev0
+                            TransAlign.PointLocation(stat, ofs, 0, East0, North0, Bearing0)
+                            CP.LabelRotation = (Math.PI / 2) - Bearing0
+                            CP.MarkerRotation = (Math.PI / 2) - Bearing0
                         End If
                     Catch
                     End Try
@@ -548,13 +546,10 @@ Public Class Commands
     ''' <param name="point_LL84"></param>
     ''' <returns></returns>
     Public Shared Function Project(point_LL84 As Point3d) As Point3d
-        Dim xyzpt As MgCoordinate = Nothing
         ' A new transform is built on every call.
-        Dim transform As MgCoordinateSystemTransform = CSTransform()
-        xyzpt = transform.Transform(point_LL84.X, point_LL84.Y)
+        Dim xyzpt As MgCoordinate = CSTransform().Transform(point_LL84.X, point_LL84.Y)
         'return Point3D in new projection
-        Dim returnPt = New Point3d(xyzpt.X, xyzpt.Y, xyzpt.Z)
-        Return returnPt
+        Return New Point3d(xyzpt.X, xyzpt.Y, xyzpt.Z)
     End Function
 
     ''' <summary>
@@ -564,18 +559,15 @@ Public Class Commands
         'Have target cs.
         Dim doc As CivilDocument = CivilApplication.ActiveDocument
         ' The target system is the drawing's coordinate system setting.
-        Dim targeCsCode As String = doc.Settings.DrawingSettings.UnitZoneSettings.CoordinateSystemCode
-        Debug.Print("Current CS: " & targeCsCode)
+        Dim targetCsCode As String = doc.Settings.DrawingSettings.UnitZoneSettings.CoordinateSystemCode
+        Debug.Print("Current CS: " & targetCsCode)
         'Set up a csfactory
         Dim csFactory As New MgCoordinateSystemFactory
-        Dim tcs As MgCoordinateSystem = csFactory.CreateFromCode(targeCsCode) 'auto cad drawing local CSYS
-        Dim transformer As MgCoordinateSystemTransform
+        Dim tcs As MgCoordinateSystem = csFactory.CreateFromCode(targetCsCode) 'auto cad drawing local CSYS
         'Transform from LL84
-        'to the targeCs defined above.
+        'to the target cs defined above.
         Dim wsc As MgCoordinateSystem = csFactory.Create("LL84")
-        transformer = csFactory.GetTransform(wsc, tcs)
-        transformer = transformer
-        Return transformer
+        Return csFactory.GetTransform(wsc, tcs)
     End Function
 
 End Class
