@@ -128,7 +128,6 @@ Public Class CheckCLForm
 
   Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         '----------------------
-        Dim stationString As String
         Dim offset As Double
         Dim station As Double
         Dim alignment As alignment

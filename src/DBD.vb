@@ -66,7 +66,6 @@ Public Class DBD
                 Dim L1 As Double
                 L1 = (dist * metric)
 
-                Dim pt1(2) As Double
                 drawline(angr, L1)
             End If
 

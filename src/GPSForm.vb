@@ -264,8 +264,6 @@ Public Class GPSForm
 
                     circ.Center = New Point3d(CDbl(textEasting.Text), CDbl(textNorthing.Text), 0)
 
-                    Dim intcol As New IntegerCollection
-
                 Catch
                     acDoc.Editor.WriteMessage("Drawloc circle error" & vbCrLf)
                 End Try
@@ -439,8 +437,7 @@ Public Class GPSForm
         Dim cs_transform As MgCoordinateSystemTransform = CSTransform()
 
         coord = cs_transform.Transform(point_LL84.X, point_LL84.Y)
-        Dim projectedpoint As Point3d = New Point3d(coord.X, coord.Y, coord.Z)
-        Return projectedpoint
+        Return New Point3d(coord.X, coord.Y, coord.Z)
     End Function
 
 

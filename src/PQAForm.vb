@@ -29,13 +29,6 @@ Public Class PQAForm
         ' create a reference to the active Civil 3D document
         Dim civDoc As CivilDocument = CivilApplication.ActiveDocument
 
-        Dim pt As Point3d
-        Dim loc As Point3d
-
-        Dim sf As SurveyFigure
-        Dim objectids As ObjectIdCollection
-        Dim sfId As ObjectId
-
         Dim pg As PointGroup
         Dim pgId As ObjectId
 

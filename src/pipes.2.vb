@@ -350,7 +350,6 @@ Public Class TestClass
 
         'last qa try
         Dim curalignment As Autodesk.Civil.DatabaseServices.Alignment
-        Dim objec As Object
         Dim qas As New List(Of QAItem)
 
         Dim civdoc As CivilDocument
