@@ -30,8 +30,8 @@ Public Class ImageryForm
         ProjCode = thisDoc.Settings.DrawingSettings.UnitZoneSettings.CoordinateSystemCode
 
         Dim csf As New OSGeo.MapGuide.MgCoordinateSystemFactory()
-        Dim port1 As OSGeo.MapGuide.MgCoordinateSystem
-        port1 = csf.CreateFromCode(ProjCode)
+        Dim drawingCs As OSGeo.MapGuide.MgCoordinateSystem
+        drawingCs = csf.CreateFromCode(ProjCode)
 
         Me.textCS.Text = ProjCode
     End Sub
@@ -46,13 +46,13 @@ Public Class ImageryForm
         ProjCode = thisDoc.Settings.DrawingSettings.UnitZoneSettings.CoordinateSystemCode
 
         Dim csf As New OSGeo.MapGuide.MgCoordinateSystemFactory()
-        Dim port1 As OSGeo.MapGuide.MgCoordinateSystem
-        port1 = csf.CreateFromCode(ProjCode)
-        Dim wgs84 As OSGeo.MapGuide.MgCoordinateSystem
-        wgs84 = csf.CreateFromCode("WGS84.PseudoMercator")
+        Dim drawingCs As OSGeo.MapGuide.MgCoordinateSystem
+        drawingCs = csf.CreateFromCode(ProjCode)
+        Dim webMercator As OSGeo.MapGuide.MgCoordinateSystem
+        webMercator = csf.CreateFromCode("WGS84.PseudoMercator")
 
         Dim xform As OSGeo.MapGuide.MgCoordinateSystemTransform
-        xform = csf.GetTransform(port1, wgs84)
+        xform = csf.GetTransform(drawingCs, webMercator)
         Dim ptnew As OSGeo.MapGuide.MgCoordinate
         ptnew = xform.Transform(frompt(0), frompt(1))
 
@@ -71,13 +71,13 @@ Public Class ImageryForm
         ProjCode = thisDoc.Settings.DrawingSettings.UnitZoneSettings.CoordinateSystemCode
 
         Dim csf As New OSGeo.MapGuide.MgCoordinateSystemFactory()
-        Dim port1 As OSGeo.MapGuide.MgCoordinateSystem
-        port1 = csf.CreateFromCode("WGS84.PseudoMercator")
-        Dim wgs84 As OSGeo.MapGuide.MgCoordinateSystem
-        wgs84 = csf.CreateFromCode(ProjCode)
+        Dim webMercator As OSGeo.MapGuide.MgCoordinateSystem
+        webMercator = csf.CreateFromCode("WGS84.PseudoMercator")
+        Dim drawingCs As OSGeo.MapGuide.MgCoordinateSystem
+        drawingCs = csf.CreateFromCode(ProjCode)
 
         Dim xform As OSGeo.MapGuide.MgCoordinateSystemTransform
-        xform = csf.GetTransform(port1, wgs84)
+        xform = csf.GetTransform(webMercator, drawingCs)
         Dim ptnew As OSGeo.MapGuide.MgCoordinate
         ptnew = xform.Transform(frompt(0), frompt(1))
 
@@ -331,14 +331,14 @@ Public Class ImageryForm
 
                 ' Origin of the tile grid in Web Mercator metres: x starts at the west edge, y at
                 ' the north edge, and rows are counted southward from it.
-                Dim swcornerx As Double = -20037508.3427892
-                Dim swcornery As Double = 20037508.3427892
+                Dim nwcornerx As Double = -20037508.3427892
+                Dim nwcornery As Double = 20037508.3427892
                 Dim zoomline As String = Me.comboZoom.Text
                 ' Metres per pixel at the chosen zoom: world width / (256 px * 2^zoom). At zoom 18
                 ' that is 40075016.69 / 67108864 ≈ 0.597 m, so distx is a 256 px tile ≈ 152.87 m.
                 ' comboZoom.Text must be numeric, and it also goes verbatim into {z}.
-                Dim disty As Double = 40075016.68557849 / (256 * 2 ^ zoomline)
-                Dim distx As Double = 256 * disty
+                Dim pixelsize As Double = 40075016.68557849 / (256 * 2 ^ zoomline)
+                Dim distx As Double = 256 * pixelsize
 
                 Dim result As PromptPointResult = doc.Editor.GetPoint(New PromptPointOptions("First Corner:"))
                 If result.Status <> PromptStatus.OK Then
@@ -376,11 +376,11 @@ Public Class ImageryForm
                     ' Tile index = ceiling(offset / tile width) - 1. At zoom 18 an offset of 200 m
                     ' gives ceiling(1.31) - 1 = 1. An offset exactly on a tile edge, e.g. 305.74
                     ' m, gives 1, not 2.
-                    ssx = Math.Ceiling((point3(0) - swcornerx) / disty / 256#) - 1
-                    sey = Math.Ceiling((swcornery - point3(1)) / disty / 256#) - 1
+                    ssx = Math.Ceiling((point3(0) - nwcornerx) / pixelsize / 256#) - 1
+                    sey = Math.Ceiling((nwcornery - point3(1)) / pixelsize / 256#) - 1
                     point4 = towebmerc(point2)
-                    sex = Math.Ceiling((point4(0) - swcornerx) / disty / 256#) - 1
-                    ssy = Math.Ceiling((swcornery - point4(1)) / disty / 256#) - 1
+                    sex = Math.Ceiling((point4(0) - nwcornerx) / pixelsize / 256#) - 1
+                    ssy = Math.Ceiling((nwcornery - point4(1)) / pixelsize / 256#) - 1
                 Catch
                     MessageBox.Show("Coordinate System Error.")
                     ' A transform failure skips all tiles but still reaches Me.Show().
@@ -398,12 +398,12 @@ Public Class ImageryForm
                         Dim rot, distx_add, disty_add As Double
 
 
-                        left_x = i * 256 * disty + swcornerx
-                        right_x = (i + 1) * 256 * disty + swcornerx
-                        ' Rows grow southward, so row j spans from swcornery - j*tile at the top
-                        ' down to swcornery - (j+1)*tile at the bottom.
-                        bottom_y = swcornery - (j + 1) * 256 * disty
-                        top_y = swcornery - j * 256 * disty
+                        left_x = i * 256 * pixelsize + nwcornerx
+                        right_x = (i + 1) * 256 * pixelsize + nwcornerx
+                        ' Rows grow southward, so row j spans from nwcornery - j*tile at the top
+                        ' down to nwcornery - (j+1)*tile at the bottom.
+                        bottom_y = nwcornery - (j + 1) * 256 * pixelsize
+                        top_y = nwcornery - j * 256 * pixelsize
 
                         ' i and j are whole-valued Doubles, so they become plain integers in the
                         ' URL.
@@ -424,8 +424,8 @@ Public Class ImageryForm
                         ' -π/2..π/2.
                         rot = Math.Atan((point_c_LR_m(1) - point_c_LL_m(1)) / (point_c_LR_m(0) - point_c_LL_m(0)))
                         distx_add = ((point_c_LR_m(1) - point_c_LL_m(1)) ^ 2 + (point_c_LR_m(0) - point_c_LL_m(0)) ^ 2) ^ 0.5
-                        ' distx is reused here. The grid math above uses disty * 256, not distx,
-                        ' so overwriting it does not move later tiles.
+                        ' distx is reused here. The grid math above uses pixelsize * 256, not
+                        ' distx, so overwriting it does not move later tiles.
                         distx = distx_add
                         disty_add = ((point_c_UL_m(1) - point_c_LL_m(1)) ^ 2 + (point_c_UL_m(0) - point_c_LL_m(0)) ^ 2) ^ 0.5
 
@@ -447,13 +447,7 @@ finally1:
             Me.Show()
         Else
             MessageBox.Show("Specify Coordinate System in Drawing Settings.")
-
-            GoTo finally2
         End If
-
-
-
-finally2:
     End Sub
 
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
