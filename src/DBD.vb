@@ -10,12 +10,12 @@ Imports Autodesk.AutoCAD.Geometry
 ''' distance.
 ''' </summary>
 Public Class DBD
-    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub DBD_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
 
     End Sub
 
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles buttonStart.Click
+    Private Sub buttonStart_Click(sender As Object, e As EventArgs) Handles buttonStart.Click
 
         ' The placeholder texts such as "DD" are not numeric, so untouched boxes fail here.
         If IsNumeric(txtD.Text) And IsNumeric(txtM.Text) And IsNumeric(txtS.Text) And IsNumeric(txtDist.Text) Then
@@ -140,13 +140,13 @@ Public Class DBD
     ''' <summary>
     ''' Degrees is the first box in tab order, so it is selected when the window gets focus.
     ''' </summary>
-    Private Sub Form1_Enter(sender As Object, e As EventArgs) Handles Me.Enter
+    Private Sub DBD_Enter(sender As Object, e As EventArgs) Handles Me.Enter
         txtD.SelectAll()
 
 
     End Sub
 
-    Private Sub Form1_Activated(sender As Object, e As EventArgs) Handles Me.Activated
+    Private Sub DBD_Activated(sender As Object, e As EventArgs) Handles Me.Activated
         txtD.SelectAll()
 
 

@@ -9,7 +9,7 @@ Public Class alignmentForm
     ''' </summary>
     Public OID As ObjectId
     Public d As New Dictionary(Of String, ObjectId)
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles buttonOk.Click
+    Private Sub buttonOk_Click(sender As Object, e As EventArgs) Handles buttonOk.Click
         ' OK does nothing unless the list text matches a loaded name, so the dialog stays open
         ' while nothing is selected.
         If Not d.ContainsKey(listAlignments.Text) Then Return
@@ -35,7 +35,7 @@ Public Class alignmentForm
         End Using
     End Sub
 
-    Private Sub Button2_Click(sender As Object, e As EventArgs) Handles buttonCancel.Click
+    Private Sub buttonCancel_Click(sender As Object, e As EventArgs) Handles buttonCancel.Click
         Me.Close()
     End Sub
 End Class
