@@ -22,8 +22,7 @@ Public Class CheckCLForm
         Try
             '   Calculate the station and offset for the point
             alignment.StationOffset(e, n, station, offset)
-            Dim stat As String = alignment.GetStationStringWithEquations(station)
-            stoobj.Station = stat
+            stoobj.Station = alignment.GetStationStringWithEquations(station)
 
             ' The offset is rounded to three places before it is stored as text, so 1.23456
             ' becomes "1.235".
@@ -53,7 +52,7 @@ Public Class CheckCLForm
     'Find specific alignment id based on chosen text
     Using tx As Transaction = db.TransactionManager.StartTransaction()
       For Each alignmentId As ObjectId In civildoc.GetAlignmentIds
-        Dim CLAlign As Alignment = CType(tx.GetObject(alignmentId, OpenMode.ForRead), Alignment)
+        Dim CLAlign As Alignment = tx.GetObject(alignmentId, OpenMode.ForRead)
         If CLAlign.Name = name Then
           AlignmentbyName = CLAlign
         End If

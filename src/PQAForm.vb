@@ -144,7 +144,7 @@ Public Class PQAForm
                 If Not sfid.IsNull Then sdd = trans.GetObject(sfid, OpenMode.ForRead)
 
                 Dim rPoint As Point3d = p.Location
-                If sdd IsNot Nothing Then rPoint = DirectCast(sdd, Curve).GetClosestPointTo(p.Location, False)
+                If sdd IsNot Nothing Then rPoint = sdd.GetClosestPointTo(p.Location, False)
                 Dim nsfd As Double
                 ' Horizontal distance only; Z is left out. For example, offsets of 3 and 4 give
                 ' 5.000.
@@ -325,7 +325,7 @@ Public Class PQAForm
                     Dim sf As SurveyFigure = trans.GetObject(sfid, OpenMode.ForRead)
 
                     Try
-                        Dim rPoint As Point3d = DirectCast(sf, Curve).GetClosestPointTo(pt, False)
+                        Dim rPoint As Point3d = sf.GetClosestPointTo(pt, False)
                         Dim dist As Double = (((rPoint.X - pt.X) ^ 2) + ((rPoint.Y - pt.Y) ^ 2)) ^ 0.5
                         ' Strict less-than keeps the first of two equally close figures.
                         If dist < closestDist Then
@@ -391,8 +391,7 @@ Public Class PQAForm
 
                 ' Only model space is scanned. The list is built once per form load.
                 For Each objId As ObjectId In btr
-                    Dim val As Boolean = objId.ObjectClass.IsDerivedFrom(sfRxClass)
-                    If val Then
+                    If objId.ObjectClass.IsDerivedFrom(sfRxClass) Then
                         sfColl.Add(objId)
                     End If
                 Next

@@ -18,8 +18,7 @@ Public Class HVRecord
     ''' inside a field adds a column.
     ''' </summary>
     Public Function GetCSVLine() As String
-        Dim s As String = String.Format("{0},{1},{2},{3},{4},{5},{6},{7},{8},{9},{10}", Point, ID, Station, Northing, Easting, Elevation, Offset, Description, Parameter1, Parameter2, Parameter3)
-        Return s & vbNewLine
+        Return String.Format("{0},{1},{2},{3},{4},{5},{6},{7},{8},{9},{10}", Point, ID, Station, Northing, Easting, Elevation, Offset, Description, Parameter1, Parameter2, Parameter3) & vbNewLine
     End Function
 
 
