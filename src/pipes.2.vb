@@ -270,8 +270,6 @@ Public Class TestClass
     <CommandMethod("test")>
     Public Sub test()
         Dim curalignment As Autodesk.Civil.DatabaseServices.Alignment
-        Dim outputf As String = System.Environment.GetFolderPath(Environment.SpecialFolder.Desktop) & "\hv.csv"
-        Dim out As String = ""
         Dim civdoc As CivilDocument
         Dim acaddoc As Document
         Dim acaddb As Database
@@ -497,7 +495,7 @@ Public Class TestClass
             End Using
         End Using
 
-        'sort items based on station
+        'sort items based on offset
         qas.Sort(Function(x, y) x.Offset.CompareTo(y.Offset))
         report = report + "JALROTOR DTM Section Audit Report" & vbCrLf
         report = report + acaddoc.Name & vbCrLf
@@ -688,7 +686,6 @@ Public Class TestClass
                 Dim layoutslist As DBDictionary = actr.GetObject(acadb.LayoutDictionaryId, OpenMode.ForWrite)
 
 
-                Dim laydef As ObjectId = Nothing
                 ' The indexer throws when no layout is named PDF; the transaction then ends
                 ' uncommitted and nothing is removed.
                 Dim pdflay As Autodesk.AutoCAD.DatabaseServices.Layout = actr.GetObject(layoutslist("PDF"), OpenMode.ForWrite)
