@@ -101,13 +101,13 @@ Public Class GPSForm
 
 #Region "Stations and Alignments"
 
-    Private Delegate Sub AppendTxtBoxDelegate(tb As TextBox, txt As String)
+    Private Delegate Sub SetTxtBoxDelegate(tb As TextBox, txt As String)
 
-    Private Sub AppendTxtBox(tb As TextBox, txt As String)
+    Private Sub SetTxtBox(tb As TextBox, txt As String)
         If tb.InvokeRequired Then
             ' Invoke is synchronous. The worker thread waits until the UI thread has set the text,
             ' which the read-backs of the text boxes rely on.
-            tb.Invoke(New AppendTxtBoxDelegate(AddressOf AppendTxtBox), tb, txt)
+            tb.Invoke(New SetTxtBoxDelegate(AddressOf SetTxtBox), tb, txt)
             Exit Sub
         End If
         tb.Text = txt
@@ -129,8 +129,8 @@ Public Class GPSForm
                     ' a message and leaves the old station and offset shown.
                     ali.StationOffset(textEasting.Text, textNorthing.Text, sta, offset)
                     station = ali.GetStationStringWithEquations(sta)
-                    AppendTxtBox(textStation, station)
-                    AppendTxtBox(textOffset, offset)
+                    SetTxtBox(textStation, station)
+                    SetTxtBox(textOffset, offset)
                 Catch
                     doc.Editor.WriteMessage("Error station offset" & vbCrLf)
                 End Try
@@ -174,25 +174,25 @@ Public Class GPSForm
                     Loop
 
                     If cbNMEA.Checked Then
-                        AppendTxtBox(textBox1, gpsheader + gpscontent & vbCrLf & textBox1.Text)
+                        SetTxtBox(textBox1, gpsheader + gpscontent & vbCrLf & textBox1.Text)
                     End If
                     If gpsheader = "GPRMC" Then
                         ' Test mode fakes a position near 48, -93 on every GPRMC sentence. Real
                         ' positions come only from GPGGA.
                         If cbTest.Checked Then
-                            AppendTxtBox(textLat, CDbl("48" + (0.001 * Rnd())))
-                            AppendTxtBox(textLng, CDbl("-93" + (0.001 * Rnd())))
+                            SetTxtBox(textLat, CDbl("48" + (0.001 * Rnd())))
+                            SetTxtBox(textLng, CDbl("-93" + (0.001 * Rnd())))
 
                             Dim projloc As Point3d
                             Try
 
                                 ' Project expects X = longitude and Y = latitude. The values are
-                                ' read back from the text boxes, so AppendTxtBox must have set
+                                ' read back from the text boxes, so SetTxtBox must have set
                                 ' them first.
                                 projloc = Project(New Point3d(CDbl(textLng.Text), CDbl(textLat.Text), 0))
 
-                                AppendTxtBox(textEasting, projloc.X)
-                                AppendTxtBox(textNorthing, projloc.Y)
+                                SetTxtBox(textEasting, projloc.X)
+                                SetTxtBox(textNorthing, projloc.Y)
 
                                 Me.Invoke(New MethodInvoker(AddressOf drawloc))
 
@@ -223,14 +223,14 @@ Public Class GPSForm
                                 lng = If(arr(5) = "E", 1, -1) * (CDbl(Mid(arr(4), 1, 3)) _
                                         + CDbl(Mid(arr(4), 4, 7)) / 60)
 
-                                AppendTxtBox(textLat, lat)
-                                AppendTxtBox(textLng, lng)
+                                SetTxtBox(textLat, lat)
+                                SetTxtBox(textLng, lng)
 
                                 Dim gpsloc As Point3d
                                 gpsloc = Project(New Point3d(CDbl(textLng.Text), CDbl(textLat.Text), 0))
 
-                                AppendTxtBox(textEasting, gpsloc.X)
-                                AppendTxtBox(textNorthing, gpsloc.Y)
+                                SetTxtBox(textEasting, gpsloc.X)
+                                SetTxtBox(textNorthing, gpsloc.Y)
                                 Me.Invoke(New MethodInvoker(AddressOf drawloc))
 
                             Catch
